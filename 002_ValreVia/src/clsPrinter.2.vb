@@ -45,6 +45,8 @@ Partial Public Class clsPrinter
         'set margins
         ImpostaMarginiDefault()
 
+        If PdfSharp.Fonts.GlobalFontSettings.FontResolver Is Nothing And Environment.OSVersion.Platform = PlatformID.Unix Then PdfSharp.Fonts.GlobalFontSettings.FontResolver = New clsFontResolver
+
         ' One document holds every page; each jump to NEWPAGE appends a page to it, and it is
         ' saved only once all sections are drawn.
         Dim xDoc As New PdfDocument
@@ -120,11 +122,11 @@ NEWPAGE:
             'Rettangolo intorno non serve fare cosi...
 
 
-            m_XRect = New Rectangle(CInt(pWidth / 2 - 36), 0, 72, 72)
+            m_XRect = New XRect(CInt(pWidth / 2 - 36), 0, 72, 72)
             ' A missing or unreadable logo file throws. The height is zeroed so layout continues
             ' without the image.
             Try
-                xGraph.DrawImage(System.Drawing.Image.FromFile(m_ImagePath), m_XRect)
+                xGraph.DrawImage(XImage.FromFile(m_ImagePath), m_XRect)
             Catch ex As Exception
                 m_XRect.Height = 0
             End Try
@@ -138,7 +140,7 @@ NEWPAGE:
             'cambio formato perchè la stringa deve andare a capo e allargare il rettangolo
             m_sFormat.FormatFlags = StringFormatFlags.NoWrap Or StringFormatFlags.NoClip
 
-            m_XRect.Height = xGraph.Graphics.MeasureString(m_objToPrint.p_sUnderImage, Font, CInt(m_XRect.Width), m_sFormat).Height
+            m_XRect.Height = TextRenderer.MeasureText(m_objToPrint.p_sUnderImage, Font).Height
 
             m_iCurrY += m_XRect.Height
 
@@ -148,10 +150,10 @@ NEWPAGE:
 
             ImpostaFont("Arial", 10, False)
 
-            myXfont = New XFont("Arial", 10, XFontStyle.Regular)
+            myXfont = New XFont("Arial", 10, XFontStyleEx.Regular)
             m_xTxFormatter = New XTextFormatter(xGraph)
             m_xTxFormatter.Alignment = XParagraphAlignment.Center
-            m_xTxFormatter.DrawString(m_objToPrint.p_sUnderImage, myXfont, Brushes.Black, m_XRect, XStringFormat.TopLeft)
+            m_xTxFormatter.DrawString(m_objToPrint.p_sUnderImage, myXfont, XBrushes.Black, m_XRect, XStringFormat.TopLeft)
 
             m_iCurrY = m_XRect.Height
 
@@ -168,18 +170,18 @@ NEWPAGE:
             m_sFormat.FormatFlags = StringFormatFlags.NoWrap Or StringFormatFlags.NoClip
             m_sFormat.Alignment = StringAlignment.Near
 
-            m_XRect.Height = xGraph.Graphics.MeasureString(m_objToPrint.p_sIntestazioneRight, Font, CInt(m_XRect.Width), m_sFormat).Height
+            m_XRect.Height = TextRenderer.MeasureText(m_objToPrint.p_sIntestazioneRight, Font).Height
             m_XRect.X = pWidth - (m_XRect.Width)
             m_XRect.Y = m_iCurrY
 
             'stampo
             ImpostaFont("Arial", 10, False)
 
-            myXfont = New XFont("Arial", 10, XFontStyle.Regular)
+            myXfont = New XFont("Arial", 10, XFontStyleEx.Regular)
             m_xTxFormatter = New XTextFormatter(xGraph)
             m_xTxFormatter.Alignment = XParagraphAlignment.Left
 
-            m_xTxFormatter.DrawString(m_objToPrint.p_sIntestazioneRight, myXfont, Brushes.Black, m_XRect, XStringFormat.TopLeft)
+            m_xTxFormatter.DrawString(m_objToPrint.p_sIntestazioneRight, myXfont, XBrushes.Black, m_XRect, XStringFormat.TopLeft)
 
             ' Keep the right header's height so the next Y can be taken from the taller of the two
             ' header blocks.
@@ -188,7 +190,7 @@ NEWPAGE:
             ' 'print intestazione lato sinistro
             ImpostaFont("Arial", 10, True)
 
-            myXfont = New XFont("Arial", 10, XFontStyle.Bold)
+            myXfont = New XFont("Arial", 10, XFontStyleEx.Bold)
 
             'dimensiono il rettangolo
             m_XRect.Width = TextRenderer.MeasureText(m_objToPrint.p_sIntestazioneLeft, Font).Width + 5
@@ -198,13 +200,13 @@ NEWPAGE:
             m_sFormat.Alignment = StringAlignment.Near
 
             'calcolo l'altezza per lo spazio del rettangolo
-            m_XRect.Height = xGraph.Graphics.MeasureString(m_objToPrint.p_sIntestazioneLeft, Font, CInt(m_XRect.Width), m_sFormat).Height
+            m_XRect.Height = TextRenderer.MeasureText(m_objToPrint.p_sIntestazioneLeft, Font).Height
 
             m_XRect.X = m_NetPrinter.DefaultPageSettings.HardMarginX
             m_XRect.Y = m_iCurrY
 
             'stampo
-            xGraph.DrawString(m_objToPrint.p_sIntestazioneLeft, myXfont, Brushes.Black, m_XRect, m_sXFormat)
+            xGraph.DrawString(m_objToPrint.p_sIntestazioneLeft, myXfont, XBrushes.Black, m_XRect, m_sXFormat)
 
             'decido il punto Y successivo in base all'altezza massima emersa tra i due print
             If (m_XRect.Height > m_RightHeight) Then
@@ -215,7 +217,7 @@ NEWPAGE:
 
             ImpostaFont("Arial", 10, True, False, True)
 
-            myXfont = New XFont("Arial", 10, XFontStyle.Bold Or XFontStyle.Underline)
+            myXfont = New XFont("Arial", 10, XFontStyleEx.Bold Or XFontStyleEx.Underline)
             'dimensiono il rettangolo
             m_XRect.Width = TextRenderer.MeasureText(m_objToPrint.p_sIntestazioneLeft, Font).Width + 5
 
@@ -224,13 +226,13 @@ NEWPAGE:
             m_sFormat.Alignment = StringAlignment.Near
 
             'calcolo l'altezza per lo spazio del rettangolo
-            m_XRect.Height = xGraph.Graphics.MeasureString(m_objToPrint.p_sIntestazioneLeft, Font, CInt(m_XRect.Width), m_sFormat).Height
+            m_XRect.Height = TextRenderer.MeasureText(m_objToPrint.p_sIntestazioneLeft, Font).Height
 
             m_XRect.X = m_NetPrinter.DefaultPageSettings.HardMarginX
             m_XRect.Y = m_iCurrY
 
             'stampo
-            xGraph.DrawString(m_objToPrint.p_sAppartamento, myXfont, Brushes.Black, m_XRect, m_sXFormat)
+            xGraph.DrawString(m_objToPrint.p_sAppartamento, myXfont, XBrushes.Black, m_XRect, m_sXFormat)
 
             m_iCurrY += m_Rect.Height + 30
 
@@ -552,7 +554,7 @@ NEWPAGE:
         Next
 
         ' Create the font to be used
-        myXfont = New XFont("Arial", 9, XFontStyle.Bold Or XFontStyle.Italic)
+        myXfont = New XFont("Arial", 9, XFontStyleEx.Bold Or XFontStyleEx.Italic)
 
         'se è troppo piccola vado su
         If m_iCurrY + xGraph.MeasureString(m_sToPrint, myXfont).Height >= iGetPrinterHeight Then
@@ -568,16 +570,16 @@ NEWPAGE:
 
             ' Each footer line picks its own weight and slant from its flags.
             If objPie.bBold And objPie.bItalic Then
-                myXfont = New XFont("Arial", 9, XFontStyle.Bold Or XFontStyle.Italic)
+                myXfont = New XFont("Arial", 9, XFontStyleEx.Bold Or XFontStyleEx.Italic)
             ElseIf objPie.bBold And Not objPie.bItalic Then
-                myXfont = New XFont("Arial", 9, XFontStyle.Bold)
+                myXfont = New XFont("Arial", 9, XFontStyleEx.Bold)
             ElseIf Not objPie.bBold And objPie.bItalic Then
-                myXfont = New XFont("Arial", 9, XFontStyle.Italic)
+                myXfont = New XFont("Arial", 9, XFontStyleEx.Italic)
             Else
-                myXfont = New XFont("Arial", 9, XFontStyle.Regular)
+                myXfont = New XFont("Arial", 9, XFontStyleEx.Regular)
             End If
 
-            xGraph.DrawString(objPie.sStr, myXfont, XBrushes.Black, New PointF(m_iCurrX, m_iCurrY), m_sXFormat)
+            xGraph.DrawString(objPie.sStr, myXfont, XBrushes.Black, New XPoint(m_iCurrX, m_iCurrY), m_sXFormat)
 
             ' Advance by the measured height of this line in its own font.
             m_iCurrY += xGraph.MeasureString(objPie.sStr, myXfont).Height

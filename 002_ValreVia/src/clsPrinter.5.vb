@@ -129,41 +129,41 @@ Partial Public Class clsPrinter
         ' ************** SELEZIONE STILE  ****************
         Select Case cellType
             Case CELLTYPE.Title
-                myFont = New PdfSharp.Drawing.XFont("Arial", 10, PdfSharp.Drawing.XFontStyle.Bold)
+                myFont = New PdfSharp.Drawing.XFont("Arial", 10, PdfSharp.Drawing.XFontStyleEx.Bold)
             Case CELLTYPE.Totali
-                myFont = New PdfSharp.Drawing.XFont("Arial", 10, PdfSharp.Drawing.XFontStyle.Bold)
+                myFont = New PdfSharp.Drawing.XFont("Arial", 10, PdfSharp.Drawing.XFontStyleEx.Bold)
             Case CELLTYPE.TataleSpese
-                myFont = New PdfSharp.Drawing.XFont("Arial", 10, PdfSharp.Drawing.XFontStyle.Bold)
+                myFont = New PdfSharp.Drawing.XFont("Arial", 10, PdfSharp.Drawing.XFontStyleEx.Bold)
                 m_sXFormat.Alignment = PdfSharp.Drawing.XStringAlignment.Far
             Case Else
-                myFont = New PdfSharp.Drawing.XFont("Arial", 10, PdfSharp.Drawing.XFontStyle.Regular)
+                myFont = New PdfSharp.Drawing.XFont("Arial", 10, PdfSharp.Drawing.XFontStyleEx.Regular)
         End Select
 
         ' ************** DISEGNA CELLA ****************** 
         Select Case cellType
             Case CELLTYPE.Title
                 gfx.DrawRectangle(PdfSharp.Drawing.XBrushes.SlateGray, m_XRect)
-                gfx.DrawRectangle(Pens.Black, m_XRect)
+                gfx.DrawRectangle(XPens.Black, m_XRect)
             Case CELLTYPE.AllBorder
-                gfx.DrawRectangle(Pens.Black, m_XRect)
+                gfx.DrawRectangle(XPens.Black, m_XRect)
             Case CELLTYPE.LRBorder
                 ' Stampo Barra verticale 
-                gfx.DrawLine(Pens.Black, CInt(m_XRect.X), CInt(m_XRect.Y), CInt(m_XRect.X), CInt(m_XRect.Y + m_XRect.Height))
+                gfx.DrawLine(XPens.Black, CInt(m_XRect.X), CInt(m_XRect.Y), CInt(m_XRect.X), CInt(m_XRect.Y + m_XRect.Height))
                 ' Stampa barra verticale Destra
-                gfx.DrawLine(Pens.Black, CInt(m_XRect.X + m_XRect.Width), CInt(m_XRect.Y), CInt(m_XRect.X + m_XRect.Width), CInt(m_XRect.Y + m_XRect.Height))
+                gfx.DrawLine(XPens.Black, CInt(m_XRect.X + m_XRect.Width), CInt(m_XRect.Y), CInt(m_XRect.X + m_XRect.Width), CInt(m_XRect.Y + m_XRect.Height))
 
             Case CELLTYPE.TataleSpese, CELLTYPE.Totali, CELLTYPE.BottomCell
                 ' Stampo Barra verticale 
-                gfx.DrawLine(Pens.Black, CInt(m_XRect.X), CInt(m_XRect.Y), CInt(m_XRect.X), CInt(m_XRect.Y + m_XRect.Height))
+                gfx.DrawLine(XPens.Black, CInt(m_XRect.X), CInt(m_XRect.Y), CInt(m_XRect.X), CInt(m_XRect.Y + m_XRect.Height))
                 ' Stampa barra verticale Destra
-                gfx.DrawLine(Pens.Black, CInt(m_XRect.X + m_XRect.Width), CInt(m_XRect.Y), CInt(m_XRect.X + m_XRect.Width), CInt(m_XRect.Y + m_XRect.Height))
+                gfx.DrawLine(XPens.Black, CInt(m_XRect.X + m_XRect.Width), CInt(m_XRect.Y), CInt(m_XRect.X + m_XRect.Width), CInt(m_XRect.Y + m_XRect.Height))
                 ' Bordo superiore
-                gfx.DrawLine(Pens.Black, CInt(m_XRect.X), CInt(m_XRect.Y), CInt(m_XRect.X), CInt(m_XRect.Y + m_XRect.Height))
+                gfx.DrawLine(XPens.Black, CInt(m_XRect.X), CInt(m_XRect.Y), CInt(m_XRect.X), CInt(m_XRect.Y + m_XRect.Height))
                 ' Bordo finale
-                gfx.DrawLine(Pens.Black, CInt(m_XRect.X), CInt(m_XRect.Y + m_XRect.Height), CInt(m_XRect.X + m_XRect.Width), CInt(m_XRect.Y + m_XRect.Height))
+                gfx.DrawLine(XPens.Black, CInt(m_XRect.X), CInt(m_XRect.Y + m_XRect.Height), CInt(m_XRect.X + m_XRect.Width), CInt(m_XRect.Y + m_XRect.Height))
 
         End Select
-        gfx.DrawString(sTesto, myFont, Brushes.Black, m_XRect, m_sXFormat)
+        gfx.DrawString(sTesto, myFont, XBrushes.Black, m_XRect, m_sXFormat)
         Return True
     End Function
 
@@ -344,7 +344,7 @@ Partial Public Class clsPrinter
                     '' large formato cella non deve disegnare nessuna cella 'NULL'.
                     With Me
                         .m_cellStyle = (From cell As TdbGridNet.clsGridCellStyle In m_tdbGrid.p_lstCellStyle
-                                 Where cell.iRow = idx And cell.iCol = iCol Select cell).ToList()
+                                 Where cell.iRowIndex = idx And cell.iColIndex = iCol Select cell).ToList()
 
                         Dim sProva As String = .GridCellValue(idx, iCol).ToString
                         ' Only the first style that matches this cell is used. If it has no font,

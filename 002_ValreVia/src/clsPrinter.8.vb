@@ -352,7 +352,7 @@ Partial Public Class clsPrinter
                                 End If
 
                                 'prima verifica se esiste già un foglio di stile con le indicanzioni del datafield corrente
-                                lstCellStyle = (From cell In objTdbGridXLS.p_lstCellStyle Where Object.Equals(cell.iCellCurrentRow, iRow - m_OldRowIndex - 1) And Object.Equals(cell.iCellCurrentIndex, iCellIndex) And cell.oCurrentText = GridCellValue(iRow - m_OldRowIndex - 1, objTdbGridXLS.ColIndex(dcCurrent)) And cell.oFormat = dcCurrent.NumberFormat.ToString.ToLower Select cell).ToList
+                                lstCellStyle = (From cell In objTdbGridXLS.p_lstCellStyle Where cell.iRowIndex = iRow - m_OldRowIndex - 1 And cell.iColIndex = iCellIndex And cell.oCurrentText = GridCellValue(iRow - m_OldRowIndex - 1, objTdbGridXLS.ColIndex(dcCurrent)) And cell.oFormat = dcCurrent.NumberFormat.ToString.ToLower Select cell).ToList
 
                                 'Condizione di inserimento celle con stili particolari
                                 'Carica Singolo Stile

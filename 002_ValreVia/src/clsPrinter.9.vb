@@ -21,16 +21,16 @@ Partial Public Class clsPrinter
             m_lstCellStyle.Add(xlsWorkBook.CreateCellStyle)
             If iX = 7 Or iX = 8 Or iX = 6 Or iX = 1 Or iX = 17 Or iX = 5 Or iX = 3 Or iX = 2 Or iX = 4 Then
                 m_lstCellStyle(m_lstCellStyle.Count - 1).FillForegroundColor = xlsWorkBook.GetCustomPalette().GetColor(COLOREVEN).Indexed
-                m_lstCellStyle(m_lstCellStyle.Count - 1).FillPattern = NPOI.SS.UserModel.FillPattern.SOLID_FOREGROUND
+                m_lstCellStyle(m_lstCellStyle.Count - 1).FillPattern = NPOI.SS.UserModel.FillPattern.SolidForeground
             Else
                 m_lstCellStyle(m_lstCellStyle.Count - 1).FillForegroundColor = xlsWorkBook.GetCustomPalette().GetColor(COLORODD).Indexed
-                m_lstCellStyle(m_lstCellStyle.Count - 1).FillPattern = NPOI.SS.UserModel.FillPattern.SOLID_FOREGROUND
+                m_lstCellStyle(m_lstCellStyle.Count - 1).FillPattern = NPOI.SS.UserModel.FillPattern.SolidForeground
             End If
 
-            m_lstCellStyle(m_lstCellStyle.Count - 1).BorderBottom = HSSFCellStyle.BORDER_THIN
-            m_lstCellStyle(m_lstCellStyle.Count - 1).BorderRight = HSSFCellStyle.BORDER_THIN
-            m_lstCellStyle(m_lstCellStyle.Count - 1).BorderLeft = HSSFCellStyle.BORDER_THIN
-            m_lstCellStyle(m_lstCellStyle.Count - 1).BorderTop = HSSFCellStyle.BORDER_THIN
+            m_lstCellStyle(m_lstCellStyle.Count - 1).BorderBottom = NPOI.SS.UserModel.BorderStyle.Thin
+            m_lstCellStyle(m_lstCellStyle.Count - 1).BorderRight = NPOI.SS.UserModel.BorderStyle.Thin
+            m_lstCellStyle(m_lstCellStyle.Count - 1).BorderLeft = NPOI.SS.UserModel.BorderStyle.Thin
+            m_lstCellStyle(m_lstCellStyle.Count - 1).BorderTop = NPOI.SS.UserModel.BorderStyle.Thin
             m_lstCellStyle(m_lstCellStyle.Count - 1).WrapText = True
 
             Select Case iX
@@ -119,10 +119,10 @@ Partial Public Class clsPrinter
         ' Style 0 still holds the previous cell's settings, so it is reset here to thin borders in
         ' palette index 8, left alignment and wrapping. The branches below then recolour some
         ' sides with COLORDIVIDER.
-        m_lstCellStyle(0).BorderBottom = HSSFCellStyle.BORDER_THIN
-        m_lstCellStyle(0).BorderRight = HSSFCellStyle.BORDER_THIN
-        m_lstCellStyle(0).BorderLeft = HSSFCellStyle.BORDER_THIN
-        m_lstCellStyle(0).BorderTop = HSSFCellStyle.BORDER_THIN
+        m_lstCellStyle(0).BorderBottom = NPOI.SS.UserModel.BorderStyle.Thin
+        m_lstCellStyle(0).BorderRight = NPOI.SS.UserModel.BorderStyle.Thin
+        m_lstCellStyle(0).BorderLeft = NPOI.SS.UserModel.BorderStyle.Thin
+        m_lstCellStyle(0).BorderTop = NPOI.SS.UserModel.BorderStyle.Thin
         m_lstCellStyle(0).RightBorderColor = 8
         m_lstCellStyle(0).TopBorderColor = 8
         m_lstCellStyle(0).BottomBorderColor = 8
@@ -190,10 +190,10 @@ Partial Public Class clsPrinter
             ' A BackColor from cellStyle below replaces this fill.
             If iRow Mod 2 = 0 Then
                 m_lstCellStyle(0).FillForegroundColor = xlsWorkBook.GetCustomPalette().GetColor(COLOREVEN).Indexed
-                m_lstCellStyle(0).FillPattern = NPOI.SS.UserModel.FillPattern.SOLID_FOREGROUND
+                m_lstCellStyle(0).FillPattern = NPOI.SS.UserModel.FillPattern.SolidForeground
             Else
                 m_lstCellStyle(0).FillForegroundColor = xlsWorkBook.GetCustomPalette().GetColor(COLORODD).Indexed
-                m_lstCellStyle(0).FillPattern = NPOI.SS.UserModel.FillPattern.SOLID_FOREGROUND
+                m_lstCellStyle(0).FillPattern = NPOI.SS.UserModel.FillPattern.SolidForeground
             End If
         End If
         ' Alignment comes from m_tdbGrid, while the row and column counts above come from the
@@ -220,7 +220,7 @@ Partial Public Class clsPrinter
                     End If
                     If iFntColor <> -1 Then
                         m_lstCellStyle(0).FillForegroundColor = iFntColor
-                        m_lstCellStyle(0).FillPattern = NPOI.SS.UserModel.FillPattern.SOLID_FOREGROUND
+                        m_lstCellStyle(0).FillPattern = NPOI.SS.UserModel.FillPattern.SolidForeground
                     Else
                         ' No palette entry has this exact RGB, so slot m_iIndexColor is
                         ' overwritten and the counter moves on. Changing a slot recolours every
@@ -228,7 +228,7 @@ Partial Public Class clsPrinter
                         ' COLORODD if m_iIndexColor reaches 26, 28 or 29.
                         xlsWorkBook.GetCustomPalette().SetColorAtIndex(m_iIndexColor, cellStyle(0).BackColor.Value.R, cellStyle(0).BackColor.Value.G, cellStyle(0).BackColor.Value.B)
                         m_lstCellStyle(0).FillForegroundColor = xlsWorkBook.GetCustomPalette().GetColor(m_iIndexColor).Indexed
-                        m_lstCellStyle(0).FillPattern = NPOI.SS.UserModel.FillPattern.SOLID_FOREGROUND
+                        m_lstCellStyle(0).FillPattern = NPOI.SS.UserModel.FillPattern.SolidForeground
                         m_iIndexColor += 1
                     End If
                 End If
@@ -301,10 +301,10 @@ Partial Public Class clsPrinter
         m_lstCellStyle(m_lstCellStyle.Count - 1).FillForegroundColor = m_lstCellStyle(0).FillForegroundColor
         m_lstCellStyle(m_lstCellStyle.Count - 1).FillPattern = m_lstCellStyle(0).FillPattern
         m_lstCellStyle(m_lstCellStyle.Count - 1).WrapText = True
-        m_lstCellStyle(m_lstCellStyle.Count - 1).BorderBottom = HSSFCellStyle.BORDER_THIN
-        m_lstCellStyle(m_lstCellStyle.Count - 1).BorderRight = HSSFCellStyle.BORDER_THIN
-        m_lstCellStyle(m_lstCellStyle.Count - 1).BorderLeft = HSSFCellStyle.BORDER_THIN
-        m_lstCellStyle(m_lstCellStyle.Count - 1).BorderTop = HSSFCellStyle.BORDER_THIN
+        m_lstCellStyle(m_lstCellStyle.Count - 1).BorderBottom = NPOI.SS.UserModel.BorderStyle.Thin
+        m_lstCellStyle(m_lstCellStyle.Count - 1).BorderRight = NPOI.SS.UserModel.BorderStyle.Thin
+        m_lstCellStyle(m_lstCellStyle.Count - 1).BorderLeft = NPOI.SS.UserModel.BorderStyle.Thin
+        m_lstCellStyle(m_lstCellStyle.Count - 1).BorderTop = NPOI.SS.UserModel.BorderStyle.Thin
         m_lstCellStyle(m_lstCellStyle.Count - 1).RightBorderColor = m_lstCellStyle(0).RightBorderColor
         m_lstCellStyle(m_lstCellStyle.Count - 1).TopBorderColor = m_lstCellStyle(0).TopBorderColor
         m_lstCellStyle(m_lstCellStyle.Count - 1).BottomBorderColor = m_lstCellStyle(0).BottomBorderColor
