@@ -1,0 +1,69 @@
+-- Schema of the host's Access tables (the .mdb that modDati opens through Jet), which the
+-- SQLite file of the OleDb stand-in (stubs/OleDb.vb) stands for: the five tables that the SQL
+-- of modDati.CaricaDatiStampaGruppi reads, with only the fields the code reads or joins on.
+-- Dates are DATETIME holding 'yyyy-MM-dd HH:mm:ss' text, so they compare, sort and read back
+-- as DateTime; amounts are NUMERIC (read back as Decimal, as Access Currency).
+-- Make the file with: sqlite3 FILE < schema.sql
+
+-- Bookings. The printout matches a booking to its group with Equals, which needs the same
+-- types: COD_LIST_AGE is SMALLINT (Short) as it is compared with shCampo(COD_DIT_AGE), a Short;
+-- CODICE_DITTA is INTEGER like COD_DIT_AGE, the IIF of the two (shCampo is taken of it for
+-- every group, so it must be a number).
+CREATE TABLE SCHEDE (
+    GRUPPO_APPART TEXT,
+    DATA_A_GEN DATETIME,
+    DATA_P_GEN DATETIME,
+    COD_CAMERA INTEGER,
+    TRATT_GIORN INTEGER,
+    COD_LIST_PR INTEGER,
+    CODICE_DITTA INTEGER,
+    COD_LIST_AGE SMALLINT,
+    N_VOUCHER TEXT,
+    N_CAMERA TEXT,
+    PERSONE_INT INTEGER,
+    PACCHETTO BOOLEAN,
+    DAL_1 DATETIME, RETTA_1 NUMERIC, LISTINO_1 NUMERIC,
+    DAL_2 DATETIME, RETTA_2 NUMERIC, LISTINO_2 NUMERIC,
+    DAL_3 DATETIME, RETTA_3 NUMERIC, LISTINO_3 NUMERIC,
+    DAL_4 DATETIME, RETTA_4 NUMERIC, LISTINO_4 NUMERIC,
+    DAL_5 DATETIME, RETTA_5 NUMERIC, LISTINO_5 NUMERIC,
+    DAL_6 DATETIME, RETTA_6 NUMERIC, LISTINO_6 NUMERIC,
+    DAL_7 DATETIME, RETTA_7 NUMERIC, LISTINO_7 NUMERIC,
+    DAL_8 DATETIME, RETTA_8 NUMERIC, LISTINO_8 NUMERIC,
+    DAL_9 DATETIME, RETTA_9 NUMERIC, LISTINO_9 NUMERIC,
+    DAL_10 DATETIME, RETTA_10 NUMERIC, LISTINO_10 NUMERIC,
+    DAL_11 DATETIME, RETTA_11 NUMERIC, LISTINO_11 NUMERIC,
+    DAL_12 DATETIME, RETTA_12 NUMERIC, LISTINO_12 NUMERIC,
+    DAL_13 DATETIME, RETTA_13 NUMERIC, LISTINO_13 NUMERIC,
+    DAL_14 DATETIME, RETTA_14 NUMERIC, LISTINO_14 NUMERIC,
+    DAL_15 DATETIME, RETTA_15 NUMERIC, LISTINO_15 NUMERIC,
+    DAL_16 DATETIME, RETTA_16 NUMERIC, LISTINO_16 NUMERIC,
+    DAL_17 DATETIME, RETTA_17 NUMERIC, LISTINO_17 NUMERIC,
+    DAL_18 DATETIME, RETTA_18 NUMERIC, LISTINO_18 NUMERIC
+);
+
+-- Rooms.
+CREATE TABLE CAMERE (
+    PROGRESSIVO INTEGER,
+    TIPO TEXT
+);
+
+-- Board descriptions.
+CREATE TABLE DESCRIZ_DATI (
+    PROGRESSIVO INTEGER,
+    DESCRIZIONE TEXT
+);
+
+-- Price lists.
+CREATE TABLE NOMI_LISTINI_PR (
+    PROGRESSIVO INTEGER,
+    DESCRIZIONE TEXT
+);
+
+-- Companies (TIPO 'D', keyed by CODICE) and agencies (keyed by PROGRESSIVO).
+CREATE TABLE DITTE_AGENZIE (
+    CODICE INTEGER,
+    PROGRESSIVO INTEGER,
+    RAGSOC TEXT,
+    TIPO TEXT
+);
