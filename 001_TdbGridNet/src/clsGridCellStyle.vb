@@ -8,4 +8,7 @@ Public Class clsGridCellStyle
     Public ForeColor As Color? = Nothing
     Public BackColor As Color? = Nothing
     Public Font As Font = Nothing
+    ''' <summary>The cell's text and its column's NumberFormat, in lower case, when the style was set.</summary>
+    Public oCurrentText As Object = Nothing
+    Public oFormat As Object = Nothing
 End Class

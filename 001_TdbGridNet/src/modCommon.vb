@@ -3,6 +3,7 @@ Module modCommon
     Public Declare Function GetPrivateProfileString Lib "kernel32.dll" Alias "GetPrivateProfileStringA" (ByVal lpApplicationName As String, ByVal lpKeyName As String, ByVal lpDefault As String, ByVal lpReturnedString As String, ByVal nSize As Integer, ByVal lpFileName As String) As Integer
 
     Public Sub MsgEx(ByVal sMsg As String)
+        MsgBox(sMsg)
     End Sub
 
     Public Function inistring(ByVal sSection As String, ByVal sEntry As String, ByVal sFile As String) As String

@@ -107,7 +107,6 @@ Partial Public Class clsPrinter
 
         ' The alignment is reset on every call, so the Far alignment of TataleSpese affects only
         ' that cell.
-        m_sXFormat.FormatFlags = StringFormatFlags.NoClip Or StringFormatFlags.NoWrap
         m_sXFormat.Alignment = PdfSharp.Drawing.XStringAlignment.Center
         m_sXFormat.LineAlignment = PdfSharp.Drawing.XLineAlignment.Center
 
@@ -143,27 +142,27 @@ Partial Public Class clsPrinter
         Select Case cellType
             Case CELLTYPE.Title
                 gfx.DrawRectangle(PdfSharp.Drawing.XBrushes.SlateGray, m_XRect)
-                gfx.DrawRectangle(XPens.Black, m_XRect)
+                gfx.DrawRectangle(PdfSharp.Drawing.XPens.Black, m_XRect)
             Case CELLTYPE.AllBorder
-                gfx.DrawRectangle(XPens.Black, m_XRect)
+                gfx.DrawRectangle(PdfSharp.Drawing.XPens.Black, m_XRect)
             Case CELLTYPE.LRBorder
                 ' Stampo Barra verticale 
-                gfx.DrawLine(XPens.Black, CInt(m_XRect.X), CInt(m_XRect.Y), CInt(m_XRect.X), CInt(m_XRect.Y + m_XRect.Height))
+                gfx.DrawLine(PdfSharp.Drawing.XPens.Black, CInt(m_XRect.X), CInt(m_XRect.Y), CInt(m_XRect.X), CInt(m_XRect.Y + m_XRect.Height))
                 ' Stampa barra verticale Destra
-                gfx.DrawLine(XPens.Black, CInt(m_XRect.X + m_XRect.Width), CInt(m_XRect.Y), CInt(m_XRect.X + m_XRect.Width), CInt(m_XRect.Y + m_XRect.Height))
+                gfx.DrawLine(PdfSharp.Drawing.XPens.Black, CInt(m_XRect.X + m_XRect.Width), CInt(m_XRect.Y), CInt(m_XRect.X + m_XRect.Width), CInt(m_XRect.Y + m_XRect.Height))
 
             Case CELLTYPE.TataleSpese, CELLTYPE.Totali, CELLTYPE.BottomCell
                 ' Stampo Barra verticale 
-                gfx.DrawLine(XPens.Black, CInt(m_XRect.X), CInt(m_XRect.Y), CInt(m_XRect.X), CInt(m_XRect.Y + m_XRect.Height))
+                gfx.DrawLine(PdfSharp.Drawing.XPens.Black, CInt(m_XRect.X), CInt(m_XRect.Y), CInt(m_XRect.X), CInt(m_XRect.Y + m_XRect.Height))
                 ' Stampa barra verticale Destra
-                gfx.DrawLine(XPens.Black, CInt(m_XRect.X + m_XRect.Width), CInt(m_XRect.Y), CInt(m_XRect.X + m_XRect.Width), CInt(m_XRect.Y + m_XRect.Height))
+                gfx.DrawLine(PdfSharp.Drawing.XPens.Black, CInt(m_XRect.X + m_XRect.Width), CInt(m_XRect.Y), CInt(m_XRect.X + m_XRect.Width), CInt(m_XRect.Y + m_XRect.Height))
                 ' Bordo superiore
-                gfx.DrawLine(XPens.Black, CInt(m_XRect.X), CInt(m_XRect.Y), CInt(m_XRect.X), CInt(m_XRect.Y + m_XRect.Height))
+                gfx.DrawLine(PdfSharp.Drawing.XPens.Black, CInt(m_XRect.X), CInt(m_XRect.Y), CInt(m_XRect.X), CInt(m_XRect.Y + m_XRect.Height))
                 ' Bordo finale
-                gfx.DrawLine(XPens.Black, CInt(m_XRect.X), CInt(m_XRect.Y + m_XRect.Height), CInt(m_XRect.X + m_XRect.Width), CInt(m_XRect.Y + m_XRect.Height))
+                gfx.DrawLine(PdfSharp.Drawing.XPens.Black, CInt(m_XRect.X), CInt(m_XRect.Y + m_XRect.Height), CInt(m_XRect.X + m_XRect.Width), CInt(m_XRect.Y + m_XRect.Height))
 
         End Select
-        gfx.DrawString(sTesto, myFont, XBrushes.Black, m_XRect, m_sXFormat)
+        gfx.DrawString(sTesto, myFont, PdfSharp.Drawing.XBrushes.Black, m_XRect, m_sXFormat)
         Return True
     End Function
 

@@ -104,6 +104,13 @@ Partial Public Class clsPrinter
             End If
             m_tdbGrid.LstCellChangeFont(fcell, iRow, iCol)
         End If
+        ' The export applies the style only while the cell keeps this text and format.
+        If iRow > -1 And iCol > -1 Then
+            For Each cell As clsGridCellStyle In m_tdbGrid.p_lstCellStyle.Where(Function(c) c.iRowIndex = iRow And c.iColIndex = iCol)
+                cell.oCurrentText = GridCellValue(iRow, iCol)
+                cell.oFormat = m_tdbGrid.Columns(iCol).NumberFormat.ToLower
+            Next
+        End If
 
     End Sub
 

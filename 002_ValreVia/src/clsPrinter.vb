@@ -4,7 +4,6 @@ Imports ValreVia.clsValrolix
 Imports ValreVia.clsPrinter
 Imports PdfSharp.Drawing
 Imports PdfSharp.Pdf
-Imports PdfSharp
 Imports PdfSharp.Drawing.Layout
 Imports TdbGridNet
 Imports TdbGridNet.GridGlobal
@@ -402,7 +401,7 @@ Partial Public Class clsPrinter
         If iTmp < Twips / 15.0018749811 Then Return iTmp + 1 Else Return iTmp
     End Function
 
-    Public Sub ImpostaFont(ByVal sFontFamily As String, ByVal FontSize As Single, ByVal bFontBold As Boolean, ByVal bFontItalic As Boolean, Optional ByVal bFontUnderLine As Boolean = False)
+    Public Sub ImpostaFont(ByVal sFontFamily As String, ByVal FontSize As Single, Optional ByVal bFontBold As Boolean = False, Optional ByVal bFontItalic As Boolean = False, Optional ByVal bFontUnderLine As Boolean = False)
 
         ' The combined styles are tested before the single ones, so each flag set is matched by
         ' the branch that includes all of its styles.
