@@ -46,7 +46,7 @@ Public Class GridTests
         Dim grd = NewGrid("frmCols")
         grd.DataSource = Table()
         grd.GrdColAdd("Nome", "NOME", 10)
-        grd.GrdColAdd("Città", 1)
+        grd.GrdColAdd("Città", CShort(1))
         Assert.Equal(2, grd.Columns.Count)
         Assert.Equal("Nome", grd.Columns(0).Caption)
         Assert.Equal("NOME", grd.Columns(0).DataField)

@@ -4,7 +4,7 @@
 set -euo pipefail
 cd "$(dirname "$0")/.."
 export MONO_IOMAP=all PDF_OUT=${PDF_OUT:-/tmp/valrevia-pdf}
-dotnet build ValreVia.slnx -nologo -v q
+dotnet build ValreVia.slnx -nologo -v q -clp:ErrorsOnly
 runner=$(ls ~/.nuget/packages/xunit.runner.console/2.9.3/tools/net472/xunit.console.exe)
 rc=0
 timeout 1200 xvfb-run -a -s "-screen 0 1024x768x24" mono "$runner" tests/bin/Debug/net48/Tests.dll -noappdomain -parallel none -xml tests/bin/results.xml "$@" || rc=$?
