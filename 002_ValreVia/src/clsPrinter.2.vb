@@ -72,8 +72,8 @@ Partial Public Class clsPrinter
         m_dAffitto_Netto = 0
         m_dSpese = 0
         ' The queues are copies of the two lists, so dequeuing never empties the lists on
-        ' objToPrint. A row stays dequeued after a page break, so rows already drawn are not
-        ' repeated on the next page.
+        ' objToPrint. A row leaves its queue once it is drawn whole, so a row cut by a page break
+        ' is drawn on the next page.
         m_PrenQueue = New Queue(Of clsValrolixPren)(m_objToPrint.p_EuroPren)
         m_SpeseQueue = New Queue(Of clsValrolixSpese)(m_objToPrint.p_SpeseTrattenute)
 
@@ -206,7 +206,7 @@ NEWPAGE:
             m_XRect.Y = m_iCurrY
 
             'stampo
-            xGraph.DrawString(m_objToPrint.p_sIntestazioneLeft, myXfont, XBrushes.Black, m_XRect, m_sXFormat)
+            m_xTxFormatter.DrawString(m_objToPrint.p_sIntestazioneLeft, myXfont, XBrushes.Black, m_XRect, XStringFormat.TopLeft)
 
             'decido il punto Y successivo in base all'altezza massima emersa tra i due print
             If (m_XRect.Height > m_RightHeight) Then
@@ -346,7 +346,7 @@ NEWPAGE:
                 'reset x
                 m_iCurrX = CInt(m_NetPrinter.DefaultPageSettings.HardMarginX)
 
-                m_objEuroPren = m_PrenQueue.Dequeue
+                m_objEuroPren = m_PrenQueue.Peek
 
                 'stampa pren
                 m_XRect.Width = pWidth / 100 * 26
@@ -379,6 +379,7 @@ NEWPAGE:
                 m_iCurrX += m_XRect.Width
 
                 m_iCurrY += m_XRect.Height
+                m_PrenQueue.Dequeue()
             End While
 
             'stampo riga dei totali
@@ -446,7 +447,7 @@ NEWPAGE:
                 'reset x
                 m_iCurrX = CInt(m_NetPrinter.DefaultPageSettings.HardMarginX)
 
-                m_objEuroSpese = m_SpeseQueue.Dequeue
+                m_objEuroSpese = m_SpeseQueue.Peek
 
                 'stampa data
                 m_XRect.Width = pWidth / 100 * 24
@@ -464,6 +465,7 @@ NEWPAGE:
                 m_dSpese += GetDoubleValue(m_objEuroSpese.p_sAmmontare)
                 ' Only Y moves per row; X is reset at the start of each row.
                 m_iCurrY += m_XRect.Height
+                m_SpeseQueue.Dequeue()
             End While
 
 

@@ -235,7 +235,7 @@ Partial Public Class clsPrinter
                 'Disegno l'oggetto:m_objToPrint.p_EuroPren
                 Do While m_PrenQueue.Count > 0
                     m_iCurrX = -1
-                    m_objEuroPren = m_PrenQueue.Dequeue
+                    m_objEuroPren = m_PrenQueue.Peek
 
                     'disegno la cella "Prenotazione"
                     m_Rect.Width = iGetPrinterWidth / 100 * 26
@@ -279,6 +279,7 @@ Partial Public Class clsPrinter
                     m_iCurrX += m_Rect.Width
                     'faccio in modo di chiudere la cella
                     m_iCurrY += m_Rect.Height
+                    m_PrenQueue.Dequeue()
                 Loop
 
                 'disegno la riga vuota
@@ -361,7 +362,7 @@ Partial Public Class clsPrinter
                 'Disegno l'oggetto:m_objToPrint.p_SpeseTrattenute
                 Do While m_SpeseQueue.Count > 0
                     m_iCurrX = -1
-                    m_objEuroSpese = m_SpeseQueue.Dequeue
+                    m_objEuroSpese = m_SpeseQueue.Peek
 
                     'disegno la cella "Data"
                     m_Rect.Width = iGetPrinterWidth / 100 * 24
@@ -387,6 +388,7 @@ Partial Public Class clsPrinter
                     m_dSpese += GetDoubleValue(m_objEuroSpese.p_sAmmontare)
                     'faccio in modo di chiudere la cella
                     m_iCurrY += m_Rect.Height
+                    m_SpeseQueue.Dequeue()
                 Loop
 
                 'disegno la linea della cella vuota inferiore
@@ -538,8 +540,7 @@ Partial Public Class clsPrinter
                     'imposto le code che dovrò ciclare per fare in modo di svotarle ad mano che l'enumerazione procede
                     m_objToPrint = m_lstObjToPrint.Item(m_iItemCount)
                     ' The queues are built from the statement's rows, and rows leave them as they
-                    ' are taken for drawing. A row drawn on one page is therefore not repeated
-                    ' when the table continues on the next page.
+                    ' are drawn whole. A row cut by a page break is drawn on the next page.
                     m_PrenQueue = New Queue(Of clsValrolixPren)(m_objToPrint.p_EuroPren)
                     m_SpeseQueue = New Queue(Of clsValrolixSpese)(m_objToPrint.p_SpeseTrattenute)
 
