@@ -161,9 +161,9 @@ InizioPagina:
                         Case C1.Win.C1TrueDBGrid.AlignHorzEnum.Far
                             m_StrFormat.Alignment = StringAlignment.Far
                     End Select
-                    ' Style entries are matched on Row = r - 1. Only the first match is used;
-                    ' later ones are ignored.
-                    m_cellStyle = m_tdbGrid.p_lstCellStyle.Where(Function(cell) cell.iRowIndex = r - 1 And cell.iColIndex = c).Select(Function(cell) cell).ToList
+                    ' Style entries are matched on the row itself, as the row heights and the
+                    ' export match them. Only the first match is used; later ones are ignored.
+                    m_cellStyle = m_tdbGrid.p_lstCellStyle.Where(Function(cell) cell.iRowIndex = r And cell.iColIndex = c).Select(Function(cell) cell).ToList
                     m_Rect = New Rectangle(m_iWSumCol - m_tdbGrid.ColWidth(c) - 5, sumGridHeaderCol, m_tdbGrid.ColWidth(c) + 5, m_lstRowHeight(r))
 
                     Dim formtext As String
@@ -529,7 +529,7 @@ InizioPagina:
                             Exit For
                         End If
                     End If
-                    m_cellStyle = m_tdbGrid.p_lstCellStyle.Where(Function(cell) cell.iRowIndex = r - 1 And cell.iColIndex = c).Select(Function(cell) cell).ToList
+                    m_cellStyle = m_tdbGrid.p_lstCellStyle.Where(Function(cell) cell.iRowIndex = r And cell.iColIndex = c).Select(Function(cell) cell).ToList
                     m_Rect = New Rectangle(m_iWSumCol - m_tdbGrid.ColWidth(c) - 5, sumGridHeaderCol, m_tdbGrid.ColWidth(c) + 5, CInt(m_lstRowHeight(r)))
                     Dim formtext As String
                     formtext = FormattedText(GridCellValue(r, c), m_tdbGrid.Columns(c).NumberFormat.ToString.ToLower)

@@ -260,8 +260,8 @@ Partial Public Class clsPrinter
 
 
                 ' The first sheet row of each block is the caption, so every data-row index below
-                ' subtracts m_OldRowIndex and 1.
-                For iRow As Integer = m_OldRowIndex To m_OldRowIndex + objTdbGridXLS.Rows.Count - 1
+                ' subtracts m_OldRowIndex and 1, and the block ends on row m_OldRowIndex + Rows.Count.
+                For iRow As Integer = m_OldRowIndex To m_OldRowIndex + objTdbGridXLS.Rows.Count
 
                     Dim rowCurrent As NPOI.SS.UserModel.IRow = sheetEX.CreateRow(iRow)
                     Dim iCellIndex As Integer = 0
