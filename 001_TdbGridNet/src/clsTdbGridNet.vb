@@ -43,7 +43,7 @@ Public Class clsTdbGridNet
     ''' code page.
     ''' </summary>
     Public Declare Function GetPrivateProfileString Lib "kernel32" Alias "GetPrivateProfileStringA" (ByVal lpApplicationName As String, ByVal lpKeyName As String, ByVal lpDefault As String, ByVal lpReturnedString As String, ByVal nSize As Int32, ByVal lpFileName As String) As Int32
-    Public Declare Function WritePrivateProfileString Lib "kernel32" Alias "WritePrivateProfileStringA" (ByVal lpApplicationName As String, ByVal lpKeyName As String, ByVal lpString As String, ByVal lpFileName As String) As Int32
+    Public Declare Function WritePrivateProfileString Lib "kernel32" Alias "WritePrivateProfileStringA" (ByVal lpApplicationName As String, ByVal lpKeyName As String, <Runtime.InteropServices.MarshalAs(Runtime.InteropServices.UnmanagedType.LPStr)> ByVal lpString As String, ByVal lpFileName As String) As Int32
 
     Public Sub New()
         p_lstCellStyle = New List(Of clsGridCellStyle)
@@ -774,7 +774,7 @@ Public Class clsTdbGridNet
             Dim i As Integer
             For i = 0 To Me.SelectedRows.Count - 1
                 If Me.SelectedRows(i) = lBookmark Then
-                    Return Me.SelectedRows.IndexOf(i)
+                    Return Me.SelectedRows.IndexOf(lBookmark)
                 End If
             Next i
 
@@ -1049,7 +1049,7 @@ Public Class clsTdbGridNet
     ''' <summary>Autosize della colonna</summary>
     ''' <param name="sColName">Nome della colonna</param>
     Public Sub ColAutosize(sColName As String)
-        Dim spl As C1.Win.C1TrueDBGrid.C1DisplayColumn = Me.Splits(0).DisplayColumns(Me.ColIndex(sColName))
+        Dim spl As C1.Win.C1TrueDBGrid.C1DisplayColumn = Me.Splits(0).DisplayColumns(Me.Columns(sColName))
         spl.AutoSize()
     End Sub
 
@@ -1116,12 +1116,12 @@ Public Class clsTdbGridNet
 
         ' Works on a copy of the columns because each one is removed and inserted again. Changing
         ' DisplayColumns while enumerating it directly would break the enumeration.
-        For Each obDisplayColumn In oLst
+        For Each obDisplayColumn In oLst.OrderBy(Function(dc) INIGetColOrder(dc.DataColumn.DataField.ToUpper))
             ' sa le impostazioni grafiche salvate per questa colonna
             iIniColPos = ColIndex(obDisplayColumn)
             ' The column is taken out first, so the saved order is applied one column at a time.
-            ' Each insert shifts the columns after it, so the final positions match the saved ones
-            ' only when every column has a saved order.
+            ' The columns go in order of their saved position, so each insert leaves the ones
+            ' placed before it where they are.
             Me.Splits(0).DisplayColumns.RemoveAt(iIniColPos)
             ' sposto la colonna nel posto assegnato
             iColumnPosition = INIGetColOrder(obDisplayColumn.DataColumn.DataField.ToUpper)
