@@ -360,9 +360,9 @@ Public Class clsTdbGridNet
 
         Me.Columns.Add(oCol)
 
-        ' Formats the new column in the split chosen by Splits.ColCount - 1, not in split 0 as the
-        ' other adders do.
-        With Splits(Splits.ColCount - 1).DisplayColumns(oCol)
+        ' Formats the new column in split 0, as the other adders do: ColWidth, ColVisible and the
+        ' other column properties read split 0, whichever split the column is counted in.
+        With Splits(0).DisplayColumns(oCol)
 
             If lPresentation = C1.Win.C1TrueDBGrid.PresentationEnum.ComboBox Then
                 .Button = True
