@@ -124,6 +124,7 @@ Partial Public Class clsPrinter
 
         If m_bDebug Then MessageBox.Show("CARICADATI GRUPPI")
         AddDbConn("H2000MDB", sDbPath)
+        m_tbSchede = New DataTable : m_tbGruppi = New DataTable
         CaricaDatiStampaGruppi("", "", "", m_tbSchede, m_tbGruppi, m_dicDit, m_dicAge)
         ' An empty list means every loaded group is printed.
         If Me.m_lstGroupsToPrint.Count > 0 Then

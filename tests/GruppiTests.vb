@@ -1,0 +1,63 @@
+Imports ValreVia
+
+''' <summary>
+''' Group bookings read from the host's database (a SQLite file standing for the .mdb, made from
+''' stubs/schema.sql and the SQL text here) and printed or previewed by clsPrinter.
+''' </summary>
+Public Class GruppiTests
+
+    ' modDati keeps the first path given for its connection, so every test writes the same file.
+    Private Shared ReadOnly DbPath As String = IO.Path.Combine(IO.Path.GetTempPath(), "valrevia-gruppi-test.mdb")
+
+    ' Two bookings of a company group (two periods) and two of an agency group (package price).
+    Private Const DATI As String =
+        "INSERT INTO CAMERE VALUES (1,'Doppia'),(2,'Tripla');" &
+        "INSERT INTO DESCRIZ_DATI VALUES (1,'Mezza pensione'),(2,'Pensione completa');" &
+        "INSERT INTO DITTE_AGENZIE VALUES (5,50,'Rossi Viaggi','D'),(0,3,'Agenzia Sole','A');" &
+        "INSERT INTO SCHEDE (GRUPPO_APPART,DATA_A_GEN,DATA_P_GEN,COD_CAMERA,TRATT_GIORN,CODICE_DITTA,COD_LIST_AGE,N_VOUCHER,N_CAMERA,PERSONE_INT,PACCHETTO,DAL_1,RETTA_1,LISTINO_1,DAL_2,RETTA_2) VALUES" &
+        " ('ROSSI','2024-08-01 00:00:00','2024-08-08 00:00:00',1,1,5,NULL,'V-101','101',2,0,'2024-08-01 00:00:00',50,NULL,'2024-08-05 00:00:00',60)," &
+        " ('ROSSI','2024-08-01 00:00:00','2024-08-08 00:00:00',2,2,5,NULL,'V-101','102',3,0,'2024-08-01 00:00:00',70,NULL,'2024-08-05 00:00:00',80)," &
+        " ('GITA','2024-09-10 00:00:00','2024-09-13 00:00:00',2,2,NULL,3,'A-7','201',3,1,'2024-09-10 00:00:00',300,320,NULL,NULL)," &
+        " ('GITA','2024-09-10 00:00:00','2024-09-13 00:00:00',2,2,NULL,3,'A-7','202',4,1,'2024-09-10 00:00:00',300,320,NULL,NULL);"
+
+    Private Shared Sub MakeDb(ByVal sSql As String)
+        Dim sSqlFile As String = DbPath & ".sql"
+        IO.File.Delete(DbPath)
+        IO.File.WriteAllText(sSqlFile, sSql)
+        Run("sqlite3", """" & DbPath & """ "".read '" & IO.Path.GetDirectoryName(GetType(GruppiTests).Assembly.Location) & "/../../../../stubs/schema.sql'"" "".read '" & sSqlFile & "'""")
+    End Sub
+
+    ''' <summary>The printer as the host drives it: grid look first, then the groups.</summary>
+    Private Shared Function NewPrinter() As Object
+        Dim prn As Object = CreateObject("ValreVia.clsPrinter")
+        prn.ClearGrid()
+        prn.GridCaricaGrafica("", False, False, False, False, &HC0C0C0, &HFFFFFF, &H804000, 0, &HFFFFFF, &HF0F0F0, "Arial", 8)
+        Return prn
+    End Function
+
+    <Fact>
+    Public Sub PrintGruppi_PrintsAndPreviewsEachGroupWithHeadingRowsAndStayTotals()
+        MakeDb(DATI)
+        Dim prn = NewPrinter()
+        Dim sText = PrintedText(Sub() prn.PrintGruppi(DbPath))
+        Assert.Contains("Gruppo:GITA", sText)
+        ' The heading names the agency or the company (the page's text runs into the column captions).
+        Assert.Contains("Agenzia:", sText)
+        Assert.Contains("Agenzia Sole", sText)
+        Assert.Contains("A-7", sText)
+        Assert.Contains("Gruppo:ROSSI", sText)
+        Assert.Contains("Ditta: Rossi Viaggi", sText)
+        Assert.Contains("Pensione completa", sText)
+        ' 4 x 50 + 3 x 60 and 4 x 70 + 3 x 80; a package price is not multiplied by the nights.
+        Assert.Contains(Format(380D, "C"), sText)
+        Assert.Contains(Format(520D, "C"), sText)
+        Assert.Contains(Format(300D, "C"), sText)
+        Assert.Contains(Format(320D, "C"), sText)
+        ' The same printer again, previewed: per group a page of the base columns, then one of its
+        ' Listino/Retta columns and the total; each group once.
+        Dim iPages As Integer
+        Answered(Sub() prn.PrintGruppi(DbPath, True), iPages)
+        Assert.Equal(4, iPages)
+    End Sub
+
+End Class
