@@ -60,4 +60,20 @@ Public Class GruppiTests
         Assert.Equal(4, iPages)
     End Sub
 
+    <Fact>
+    Public Sub AddGroupsToPrint_PreviewsOnlyTheGroupsNamed_NoneMatchingGivesItsMessage()
+        MakeDb(DATI)
+        Dim prn = NewPrinter()
+        Dim iPages As Integer
+        prn.AddGroupsToPrint("ROSSI", "01/08/2024", "08/08/2024", "D", "5")
+        Answered(Sub() prn.PrintGruppi(DbPath, True), iPages)
+        Assert.Equal(2, iPages)
+        prn.ClearGroupsToPrint()
+        prn.AddGroupsToPrint("ROSSI", "02/08/2024", "08/08/2024", "D", "5")
+        Dim lstClosed = Answered(Sub() prn.PrintGruppi(DbPath, True), iPages)
+        ' The message, and no preview of every group after it.
+        Assert.Equal({"Attenzione!: OK"}, lstClosed)
+        Assert.Equal(-1, iPages)
+    End Sub
+
 End Class

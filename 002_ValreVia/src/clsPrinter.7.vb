@@ -133,6 +133,7 @@ Partial Public Class clsPrinter
                 Me.m_tbGruppi = (From dtRow In Me.m_tbGruppi Where Me.m_lstGroupsToPrint.Contains(sFormatoGruppo(dtRow)) Select dtRow).CopyToDataTable()
             Catch ex As Exception
                 MessageBox.Show("Non ci sono gruppi da stampare!", "Attenzione!", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+                Exit Sub
             End Try
         End If
         If m_bDebug Then MessageBox.Show("FINECARICA GRUPPI")
