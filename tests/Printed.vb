@@ -42,7 +42,10 @@ Public Module Printed
         Dim iPages As Integer = -1
         Dim tmr As New Timer With {.Interval = 500}
         AddHandler tmr.Tick, Sub()
+                                 ' While a preview is still making its pages (its StartPage is not yet held to them) it and its "Printing" box stay open.
+                                 Dim bMaking = Application.OpenForms.OfType(Of PrintPreviewDialog).Any(Function(d) PreviewPages(d) > 1000000)
                                  For Each frm As Form In Application.OpenForms.Cast(Of Form).ToList()
+                                     If bMaking AndAlso (TypeOf frm Is PrintPreviewDialog Or frm.Text = "Printing") Then Continue For
                                      If TypeOf frm Is PrintPreviewDialog Then iPages = PreviewPages(CType(frm, PrintPreviewDialog))
                                      lstClosed.Add(frm.Text & ": " & String.Join(" ", frm.Controls.Cast(Of Control).Select(Function(c) c.Text)))
                                      frm.Close()

@@ -542,7 +542,7 @@ NEWPAGE:
             ' The amount to pay is net rent plus the expenses total exactly as parsed; no sign is
             ' changed here.
             If Not DisegnaCella(xGraph, String.Format(CultureInfo.CurrentCulture, "{0:C}", m_dAffitto_Netto + m_dSpese), CELLTYPE.Totali) Then GoTo NEWPAGE
-
+            m_SecondTableDrawn = True
         End If
 
         'print pie pagina

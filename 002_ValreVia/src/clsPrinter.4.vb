@@ -483,6 +483,7 @@ Partial Public Class clsPrinter
                 If DisegnaCella(e, String.Format(System.Globalization.CultureInfo.CurrentCulture, "{0:C}", m_dAffitto_Netto + m_dSpese), CELLTYPE.Totali) = False Then
                     If m_bPrint Then Exit Sub Else Continue While
                 End If
+                m_SecondTableDrawn = True
             End If
 
             'disegno la cella "Nota"
