@@ -76,4 +76,20 @@ Public Class GruppiTests
         Assert.Equal(-1, iPages)
     End Sub
 
+    <Fact>
+    Public Sub PrintGruppi_RowsGoOnToTheNextPageWithEveryColumn()
+        ' 60 rooms: rows 1-59 at 50, room 60 at 77.
+        MakeDb("INSERT INTO CAMERE VALUES (1,'Doppia'); INSERT INTO DESCRIZ_DATI VALUES (1,'BB');" &
+               "WITH RECURSIVE n(i) AS (SELECT 1 UNION ALL SELECT i+1 FROM n WHERE i<60) " &
+               "INSERT INTO SCHEDE (GRUPPO_APPART,DATA_A_GEN,DATA_P_GEN,COD_CAMERA,TRATT_GIORN,N_CAMERA,PERSONE_INT,PACCHETTO,DAL_1,RETTA_1) " &
+               "SELECT 'GRANDE','2024-08-01 00:00:00','2024-08-03 00:00:00',1,1,'R'||i,2,0,'2024-08-01 00:00:00',iif(i=60,77,50) FROM n;")
+        Dim prn = NewPrinter()
+        Dim sText = PrintedText(Sub() prn.PrintGruppi(DbPath))
+        ' The last page: the Retta and Tot Soggiorno columns of the rows after the break.
+        Dim sUltima = sText.Split(vbFormFeed).Last(Function(p) p.Trim() <> "")
+        Assert.Contains("Retta 1", sUltima)
+        Assert.Contains(Format(77D, "C"), sUltima)
+        Assert.Contains(Format(154D, "C"), sUltima)
+    End Sub
+
 End Class

@@ -233,11 +233,12 @@ Partial Public Class clsPrinter
                 End If
 
             Next
-            ' Rows are left over, so the group continues on the next page with the same
-            ' columns.
+            ' Rows are left over, so the group continues on the next page from its first
+            ' column.
             If iNewOldRow > 0 Then
                 'incremento posizione verticale
                 m_OldIndex2 = CInt(iNewOldRow + 1)
+                Me.m_OldColIndex = 0
 
                 If Not PrinterSettings.PrintRange = PrintRange.SomePages Then
 
