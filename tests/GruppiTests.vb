@@ -92,4 +92,45 @@ Public Class GruppiTests
         Assert.Contains(Format(154D, "C"), sUltima)
     End Sub
 
+    Private Shared Function Carica(ByVal sArr As String, ByVal sPar As String, ByVal sGruppo As String, Optional ByRef tbGruppi As DataTable = Nothing, Optional ByRef dicDit As Dictionary(Of String, String) = Nothing, Optional ByRef dicAge As Dictionary(Of String, String) = Nothing) As DataTable
+        Dim tbSchede As New DataTable
+        tbGruppi = New DataTable
+        modDati.AddDbConn(modDati.DBH2000, DbPath)
+        Assert.True(modDati.CaricaDatiStampaGruppi(sArr, sPar, sGruppo, tbSchede, tbGruppi, dicDit, dicAge))
+        Return tbSchede
+    End Function
+
+    <Fact>
+    Public Sub CaricaDatiStampaGruppi_FiltersBookings_ListsEveryGroupWithAgencyBeforeCompany()
+        MakeDb(DATI & "INSERT INTO SCHEDE (GRUPPO_APPART,DATA_A_GEN,DATA_P_GEN,COD_CAMERA,TRATT_GIORN,CODICE_DITTA,COD_LIST_AGE,N_CAMERA) VALUES" &
+               " ('MISTO','2024-08-01 00:00:00','2024-08-08 00:00:00',1,1,5,3,'301'),('SOLI','2024-08-01 00:00:00','2024-08-03 00:00:00',1,1,NULL,NULL,'302');")
+        Dim tbGruppi As DataTable = Nothing, dicDit As Dictionary(Of String, String) = Nothing, dicAge As Dictionary(Of String, String) = Nothing
+        Dim Camere = Function(tb As DataTable) String.Join(",", tb.Rows.Cast(Of DataRow).Select(Function(r) r("N_CAMERA")))
+        Assert.Equal("101,102,301,302", Camere(Carica("2024-08-01", "", "")))
+        Assert.Equal("101,102,301", Camere(Carica("", "2024-08-08", "")))
+        Assert.Equal("201,202", Camere(Carica("", "", "GITA")))
+        Assert.Equal("101,102", Camere(Carica("2024-08-01", "2024-08-08", "ROSSI", tbGruppi, dicDit, dicAge)))
+        ' The group list ignores the filters; an agency code goes before a company code.
+        Assert.Equal({"GITA A 3 A-7", "MISTO A 3 ", "ROSSI D 5 V-101", "SOLI   "},
+                     tbGruppi.Rows.Cast(Of DataRow).Select(Function(r) r("GRUPPO_APPART") & " " & r("TIPODA") & " " & r("COD_DIT_AGE").ToString() & " " & r("N_VOUCHER").ToString()))
+        Assert.Equal("ROSSI 01/08/2024 08/08/2024", tbGruppi.Rows(2)("TITOLO"))
+        Assert.Equal("Rossi Viaggi", dicDit("5"))
+        Assert.Equal("Agenzia Sole", dicAge("3"))
+    End Sub
+
+    <Fact>
+    Public Sub cCalcolaPreventivo_EachPeriodToTheNext_TheLastToDeparture_ASameDayPeriodIsOneDay()
+        ' A: 18 periods of 10, one a day from 01/08, the last running to departure on 21/08 (3 days).
+        Dim sCampi = String.Join("", Enumerable.Range(1, 18).Select(Function(i) ",DAL_" & i & ",RETTA_" & i))
+        Dim sValori = String.Join("", Enumerable.Range(1, 18).Select(Function(i) ",'2024-08-" & i.ToString("00") & " 00:00:00',10"))
+        MakeDb("INSERT INTO CAMERE VALUES (1,'Doppia'); INSERT INTO DESCRIZ_DATI VALUES (1,'BB');" &
+               "INSERT INTO SCHEDE (GRUPPO_APPART,DATA_A_GEN,DATA_P_GEN,COD_CAMERA,TRATT_GIORN,PACCHETTO" & sCampi & ") VALUES" &
+               " ('A','2024-08-01 00:00:00','2024-08-21 00:00:00',1,1,0" & sValori & ");" &
+               "INSERT INTO SCHEDE (GRUPPO_APPART,DATA_A_GEN,DATA_P_GEN,COD_CAMERA,TRATT_GIORN,PACCHETTO,DAL_1,RETTA_1) VALUES" &
+               " ('B','2024-08-01 00:00:00','2024-08-01 00:00:00',1,1,0,'2024-08-01 00:00:00',10);")
+        Dim tb = Carica("", "", "")
+        Assert.Equal(17 * 10D + 3 * 10D, modDati.cCalcolaPreventivo(tb.Rows(0)))
+        Assert.Equal(10D, modDati.cCalcolaPreventivo(tb.Rows(1)))
+    End Sub
+
 End Class
