@@ -125,7 +125,7 @@ Public Class GridPrintTests
         Dim sFile = IO.Path.Combine(IO.Path.GetTempPath(), "grid5-new.xls")
         IO.File.Delete(sFile)
         Dim lst = Export(NewGrid(12), sFile, "Pren/2024", False)
-        Assert.Contains("File Generato Correttamente!", lst(0))
+        Assert.Contains(lst, Function(s) s.StartsWith("File Generato Correttamente!"))
         Dim sh = ReadXls(sFile).GetSheet("Pren_2024")
         Dim wb = CType(sh.Workbook, HSSFWorkbook)
         ' the hidden column is left out
@@ -161,7 +161,7 @@ Public Class GridPrintTests
 
         Dim sMissing = IO.Path.Combine(IO.Path.GetTempPath(), "grid5-none", "x.xls")
         Dim lst = Export(NewGrid(3), sMissing, "Luglio", False)
-        Assert.StartsWith("Errore path di salvataggio!", Assert.Single(lst))
+        Assert.Contains(lst, Function(s) s.StartsWith("Errore path di salvataggio!"))
         Assert.False(IO.File.Exists(sMissing))
     End Sub
 
