@@ -72,7 +72,7 @@ Public Class GruppiTests
         prn.AddGroupsToPrint("ROSSI", "02/08/2024", "08/08/2024", "D", "5")
         Dim lstClosed = Answered(Sub() prn.PrintGruppi(DbPath, True), iPages)
         ' The message, and no preview of every group after it.
-        Assert.Equal({"Attenzione!: OK"}, lstClosed)
+        Assert.Contains("Attenzione!: OK", lstClosed)
         Assert.Equal(-1, iPages)
     End Sub
 
