@@ -141,4 +141,80 @@ Public Class PrinterTests
         Next
     End Sub
 
+    <Fact>
+    Public Sub PrinterChoice_ByNameInAnyCaseDefaultOrKeptWithItsMessage()
+        Dim prn = NewPrinter()
+        Assert.Equal("PDF", prn.GetDefaultPrinter)
+        Assert.Empty(Answered(Sub() prn.ImpostaStampante("pdf")))
+        Assert.Equal("PDF", prn.PrinterSettings.PrinterName)
+        Assert.Empty(Answered(Sub() prn.ImpostaStampante("")))
+        Assert.Equal("PDF", prn.PrinterSettings.PrinterName)
+        Assert.StartsWith("Stampante non presente!", Answered(Sub() prn.ImpostaStampante("Nessuna")).Single)
+        Assert.Equal("PDF", prn.PrinterSettings.PrinterName)
+        Assert.StartsWith("Errore Stampante!", Answered(Sub() prn.ImpostaStampante("", True)).Single)
+        ' A cancelled printer dialog leaves the printer as it was: the document keeps the settings the host sees.
+        Dim sChosen As String = "x"
+        Answered(Sub() sChosen = prn.sShowPrinterDialog())
+        Assert.Equal("", sChosen)
+        Dim doc As PrintDocument = GetType(clsPrinter).GetField("m_NetPrinter", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(prn)
+        Assert.Same(prn.PrinterSettings, doc.PrinterSettings)
+    End Sub
+
+    <Fact>
+    Public Sub PrinterArea_FollowsTheOrientationOnceMarkedStale()
+        Dim prn = NewPrinter()
+        Dim iW As Integer = prn.iGetPrinterWidth, iH As Integer = prn.iGetPrinterHeight
+        Assert.True(iW > 0 And iW < iH)
+        Dim doc As PrintDocument = GetType(clsPrinter).GetField("m_NetPrinter", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(prn)
+        doc.DefaultPageSettings.Landscape = True
+        Assert.Equal(iW, prn.iGetPrinterWidth)
+        prn.BorderMargin = 10
+        Assert.Equal({iH, iW}, {prn.iGetPrinterWidth, prn.iGetPrinterHeight})
+    End Sub
+
+    <Fact>
+    Public Sub ImpostaFont_GivesEachStyleCombination()
+        Dim prn = NewPrinter()
+        Dim pFont = GetType(clsPrinter).GetProperty("Font", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+        For i = 0 To 7
+            prn.ImpostaFont("Arial", 9, (i And 1) <> 0, (i And 2) <> 0, (i And 4) <> 0)
+            Dim f As Font = pFont.GetValue(prn)
+            Assert.Equal({(i And 1) <> 0, (i And 2) <> 0, (i And 4) <> 0, True}, {f.Bold, f.Italic, f.Underline, f.Size = 9})
+        Next
+        prn.ImpostaFont("Arial", 12)
+        Assert.Equal(FontStyle.Regular, pFont.GetValue(prn).Style)
+    End Sub
+
+    <Fact>
+    Public Sub Convert_RoundsUp()
+        Dim prn = NewPrinter()
+        Assert.Equal({151, -150, 3, 1, 4, 38, 2, 10, 567, 171, 2, 10},
+                     {prn.ConvertPXtoTwips(10), prn.ConvertPXtoTwips(-10), prn.ConvertPXtoMM(10), prn.ConvertPXtoMM(1),
+                      prn.ConvertMMtoPX(1), prn.ConvertMMtoPX(10), prn.ConvertTwipsToMM(60), prn.ConvertTwipsToMM(567),
+                      prn.ConvertMMtoTwips(10), prn.ConvertMMtoTwips(3), prn.ConvertTwipsToPX(16), prn.ConvertTwipsToPX(150)})
+    End Sub
+
+    <Fact>
+    Public Sub ShowMessage_ProgressWindowReachedFromTheCallersThread()
+        Dim prn = NewPrinter()
+        For Each iRun In {1, 2}
+            prn.ShowMessage()
+            Try
+                prn.MessageMaxVal(3)
+                For i = 1 To 3 : prn.MessageAddValue() : Next
+                For w = 1 To 300 : If Application.OpenForms.OfType(Of frmMessage).Any Then Exit For Else Threading.Thread.Sleep(10)
+                Next
+                Dim frm = Application.OpenForms.OfType(Of frmMessage).Single
+                Assert.Equal({2, 3}, {frm.prBar.Value, frm.prBar.Maximum})
+                Assert.StartsWith("Caricamento dati", frm.lblMessage.Text)
+                prn.MessageClear()
+                Assert.Equal(0, frm.prBar.Value)
+            Finally
+                prn.CloseMessage()
+            End Try
+            Threading.Thread.Sleep(300)
+            Assert.Empty(Application.OpenForms.OfType(Of frmMessage))
+        Next
+    End Sub
+
 End Class

@@ -372,12 +372,17 @@ Partial Public Class clsPrinter
 #Region "MESSAGE"
     ''' <summary>
     ''' The window runs on a new thread, where ShowDialog runs its own message loop, so the caller's
-    ''' thread stays free for the work. This returns before the window exists.
+    ''' thread stays free for the work. This returns once the new window exists, so the calls
+    ''' that follow find it.
     ''' </summary>
     Public Sub ShowMessage()
         Dim thr As Threading.Thread
+        ' A window already closed has no thread left to close it again.
+        If m_frmMessage IsNot Nothing AndAlso Not m_frmMessage.Visible Then m_frmMessage = Nothing
+        Dim frmOld As frmMessage = m_frmMessage
         thr = New Threading.Thread(AddressOf Handle_ShowMessage)
         thr.Start()
+        Do Until m_frmMessage IsNot frmOld AndAlso m_frmMessage.IsHandleCreated : Threading.Thread.Sleep(10) : Loop
     End Sub
 
     Private Sub Handle_ShowMessage()
@@ -392,9 +397,9 @@ Partial Public Class clsPrinter
         Me.m_frmMessage.ShowDialog()
     End Sub
     ''' <summary>
-    ''' These methods need m_frmMessage set, and it is assigned on the thread started by
-    ''' ShowMessage, not by ShowMessage itself. Calls from other threads go through Invoke, which
-    ''' waits until the owning thread has run the handler.
+    ''' These methods need m_frmMessage set: it is assigned on the thread started by ShowMessage,
+    ''' which waits for it. Calls from other threads go through Invoke, which waits until the
+    ''' owning thread has run the handler.
     ''' </summary>
     Public Sub CloseMessage()
         If Me.m_frmMessage.InvokeRequired Then

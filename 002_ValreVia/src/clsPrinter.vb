@@ -243,11 +243,9 @@ Partial Public Class clsPrinter
 
         Dim PrintDialog As New PrintDialog()
 
-        ' The current settings are handed to the dialog before m_NetPrinter is replaced. On cancel
-        ' the method returns an empty string and m_NetPrinter stays as the new PrintDocument
-        ' created just below.
+        ' The current settings are handed to the dialog. On cancel the method returns an empty
+        ' string and the printer stays as it was.
         If Not IsNothing(Me.m_NetPrinter) Then PrintDialog.PrinterSettings = Me.m_NetPrinter.PrinterSettings
-        m_NetPrinter = New PrintDocument
         If PrintDialog.ShowDialog = System.Windows.Forms.DialogResult.OK Then
             m_NetPrinter = New PrintDocument()
             m_NetPrinterSettings = New System.Drawing.Printing.PrinterSettings
