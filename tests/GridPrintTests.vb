@@ -108,12 +108,9 @@ Public Class GridPrintTests
         Assert.Equal(3, sPages.Length)
         Assert.Contains("Nota 4", sPages(0))
         Assert.DoesNotContain("Cliente", sPages(0))
-        ' (Mono keeps one Graphics, so a second printed page is moved off the paper: page 3 alone)
-        prn.PrinterSettings.FromPage = 3
-        Dim sText = PrintedText(Sub() prn.PrintGrid())
-        Assert.Contains("Cliente 60", sText)
-        Assert.DoesNotContain("Cliente 1 ", sText)
-        Assert.DoesNotContain("Nota", sText)
+        Assert.Contains("Cliente 60", sPages(1))
+        Assert.DoesNotContain("Cliente 1 ", sPages(1))
+        Assert.DoesNotContain("Nota", sPages(1))
     End Sub
 
     Private Shared Function Rgb(wb As HSSFWorkbook, cell As ICell) As String

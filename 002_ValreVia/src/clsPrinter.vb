@@ -212,6 +212,9 @@ Partial Public Class clsPrinter
     End Sub
     'LANDSCAPE
     Private Sub ImpostaMarginistampa(ByRef e As PrintPageEventArgs)
+        ' The translation is set anew for each page, because Mono hands every page of a job the
+        ' same Graphics.
+        e.Graphics.ResetTransform()
         ' In landscape, the Y offset is passed as the X translation and the X offset as the Y
         ' translation, to match the swapped area above.
         If m_NetPrinter.DefaultPageSettings.Landscape Then
