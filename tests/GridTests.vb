@@ -243,6 +243,14 @@ Public Class GridTests
         Assert.Equal(11, CInt(grd2.ColFont(0).Size))
         Assert.True(grd2.p_bSfondoBianco)
         Assert.Equal("", grd2.p_sNomeStampante)
+
+        ' the same layout on a form whose grid now has only NOME and CITTA (saved at 2 and 3)
+        Dim grd3 = NewGrid("frmRound")
+        grd3.DataSource = Table()
+        grd3.GrdColAdd("Città", "CITTA", 8)
+        grd3.GrdColAdd("Nome", "NOME", 10)
+        grd3.CaricaGraficaSettaggiGriglia()
+        Assert.Equal("NOME,CITTA", Order(grd3))
     End Sub
 
     <Fact>
@@ -321,7 +329,8 @@ Public Class GridTests
         grd.FooterAndColSameBackColor("Città")
         Assert.Equal(Color.Orange, grd.ColFooterBackColor(1))
         grd.SelectedRows.AddRange({1, 3})
-        Assert.Equal({1, 0}, {grd.IsSelected(3), grd(7)})
+        ' a bookmark that is not selected is not at any position
+        Assert.Equal({1, 0, -1}, {grd.IsSelected(3), grd(1), grd(7)})
     End Sub
 
     <Fact>

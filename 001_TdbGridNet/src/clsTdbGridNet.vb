@@ -96,14 +96,20 @@ Public Class clsTdbGridNet
         End If
 
         iIndex = -1
+        Dim iZeroWidthCount As Integer = 0
 
         ' Shrinks the columns one pixel at a time, round robin, until the horizontal scroll bar
-        ' disappears. Hidden and button columns are included in the rotation, and the loop has no
-        ' other exit.
-        Do While Me.HScrollBar.Visible = True
+        ' disappears. Hidden and button columns are included in the rotation. A column stops at
+        ' width 0, and the loop also ends once a whole round finds every column at 0.
+        Do While Me.HScrollBar.Visible = True And iZeroWidthCount < Splits(0).DisplayColumns.Count
             iIndex = iIndex + 1
             If iIndex > Splits(0).DisplayColumns.Count - 1 Then iIndex = 0
-            Splits(0).DisplayColumns(iIndex).Width = Splits(0).DisplayColumns(iIndex).Width - 1
+            If Splits(0).DisplayColumns(iIndex).Width > 0 Then
+                Splits(0).DisplayColumns(iIndex).Width = Splits(0).DisplayColumns(iIndex).Width - 1
+                iZeroWidthCount = 0
+            Else
+                iZeroWidthCount = iZeroWidthCount + 1
+            End If
         Loop
 
     End Sub
@@ -778,7 +784,7 @@ Public Class clsTdbGridNet
                 End If
             Next i
 
-            Return False
+            Return -1
         End Get
     End Property
 
@@ -1126,7 +1132,8 @@ Public Class clsTdbGridNet
             ' sposto la colonna nel posto assegnato
             iColumnPosition = INIGetColOrder(obDisplayColumn.DataColumn.DataField.ToUpper)
             If iColumnPosition <> -1 Then
-                Me.Splits(0).DisplayColumns.Insert(iColumnPosition, obDisplayColumn)
+                ' A layout saved with more columns can hold a position past the last one.
+                Me.Splits(0).DisplayColumns.Insert(Math.Min(iColumnPosition, Me.Splits(0).DisplayColumns.Count), obDisplayColumn)
             Else
                 ' With no saved order, the column goes back to the position it had just before
                 ' removal.
@@ -1398,8 +1405,8 @@ Public Class clsTdbGridNet
         'imposto le impostazioni grafiche
         WriteIniString(sSezione, "FontName", p_sIniGriglie, Me.Font.FontFamily.Name)
         WriteIniString(sSezione, "FontSize", p_sIniGriglie, Me.Font.Size)
-        WriteIniString(sSezione, "FontBold", p_sIniGriglie, If(Me.Font.Style = FontStyle.Bold, "-1", "0"))
-        WriteIniString(sSezione, "FontItalic", p_sIniGriglie, If(Me.Font.Style = FontStyle.Italic, "-1", "0"))
+        WriteIniString(sSezione, "FontBold", p_sIniGriglie, If(Me.Font.Bold, "-1", "0"))
+        WriteIniString(sSezione, "FontItalic", p_sIniGriglie, If(Me.Font.Italic, "-1", "0"))
         WriteIniString(sSezione, "AdattaColonneAuto", p_sIniGriglie, If(bAdattaColonneAuto = True, "-1", "0"))
         WriteIniString(sSezione, "RicalcolaColCarat", p_sIniGriglie, If(p_bLarghezzaColCar = True, "-1", "0"))
         ' This key is the marker INICheckContainsGrid looks for. Without it, the saved layout is
