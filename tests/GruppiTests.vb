@@ -18,7 +18,14 @@ Public Class GruppiTests
         " ('ROSSI','2024-08-01 00:00:00','2024-08-08 00:00:00',1,1,5,NULL,'V-101','101',2,0,'2024-08-01 00:00:00',50,NULL,'2024-08-05 00:00:00',60)," &
         " ('ROSSI','2024-08-01 00:00:00','2024-08-08 00:00:00',2,2,5,NULL,'V-101','102',3,0,'2024-08-01 00:00:00',70,NULL,'2024-08-05 00:00:00',80)," &
         " ('GITA','2024-09-10 00:00:00','2024-09-13 00:00:00',2,2,NULL,3,'A-7','201',3,1,'2024-09-10 00:00:00',300,320,NULL,NULL)," &
-        " ('GITA','2024-09-10 00:00:00','2024-09-13 00:00:00',2,2,NULL,3,'A-7','202',4,1,'2024-09-10 00:00:00',300,320,NULL,NULL);"
+        " ('GITA','2024-09-10 00:00:00','2024-09-13 00:00:00',2,2,NULL,3,'A-7','202',4,1,'2024-09-10 00:00:00',300,NULL,NULL,NULL);"
+
+    ' One group of 60 rooms: rows 1-59 at 50, room 60 at 77, on four pages (two column bands, twice).
+    Private Const GRANDE As String =
+        "INSERT INTO CAMERE VALUES (1,'Doppia'); INSERT INTO DESCRIZ_DATI VALUES (1,'BB');" &
+        "WITH RECURSIVE n(i) AS (SELECT 1 UNION ALL SELECT i+1 FROM n WHERE i<60) " &
+        "INSERT INTO SCHEDE (GRUPPO_APPART,DATA_A_GEN,DATA_P_GEN,COD_CAMERA,TRATT_GIORN,N_CAMERA,PERSONE_INT,PACCHETTO,DAL_1,RETTA_1) " &
+        "SELECT 'GRANDE','2024-08-01 00:00:00','2024-08-03 00:00:00',1,1,'R'||i,2,0,'2024-08-01 00:00:00',iif(i=60,77,50) FROM n;"
 
     Private Shared Sub MakeDb(ByVal sSql As String)
         Dim sSqlFile As String = DbPath & ".sql"
@@ -52,6 +59,7 @@ Public Class GruppiTests
         Assert.Contains(Format(380D, "C"), sText)
         Assert.Contains(Format(520D, "C"), sText)
         Assert.Contains(Format(300D, "C"), sText)
+        ' Listino 1 is printed: one GITA room has it, the other has none.
         Assert.Contains(Format(320D, "C"), sText)
         ' The same printer again, previewed: per group a page of the base columns, then one of its
         ' Listino/Retta columns and the total; each group once.
@@ -78,11 +86,7 @@ Public Class GruppiTests
 
     <Fact>
     Public Sub PrintGruppi_RowsGoOnToTheNextPageWithEveryColumn()
-        ' 60 rooms: rows 1-59 at 50, room 60 at 77.
-        MakeDb("INSERT INTO CAMERE VALUES (1,'Doppia'); INSERT INTO DESCRIZ_DATI VALUES (1,'BB');" &
-               "WITH RECURSIVE n(i) AS (SELECT 1 UNION ALL SELECT i+1 FROM n WHERE i<60) " &
-               "INSERT INTO SCHEDE (GRUPPO_APPART,DATA_A_GEN,DATA_P_GEN,COD_CAMERA,TRATT_GIORN,N_CAMERA,PERSONE_INT,PACCHETTO,DAL_1,RETTA_1) " &
-               "SELECT 'GRANDE','2024-08-01 00:00:00','2024-08-03 00:00:00',1,1,'R'||i,2,0,'2024-08-01 00:00:00',iif(i=60,77,50) FROM n;")
+        MakeDb(GRANDE)
         Dim prn = NewPrinter()
         Dim sText = PrintedText(Sub() prn.PrintGruppi(DbPath))
         ' The last page: the Retta and Tot Soggiorno columns of the rows after the break.
@@ -90,6 +94,40 @@ Public Class GruppiTests
         Assert.Contains("Retta 1", sUltima)
         Assert.Contains(Format(77D, "C"), sUltima)
         Assert.Contains(Format(154D, "C"), sUltima)
+    End Sub
+
+    ''' <summary>The printed pages of a range, and where the first page's group heading stands.</summary>
+    Private Shared Function PrintedRange(ByVal iFrom As Integer, ByVal iTo As Integer, ByRef dHeadingY As Double) As List(Of String)
+        Dim prn = NewPrinter()
+        prn.PrinterSettings.PrintRange = Drawing.Printing.PrintRange.SomePages
+        prn.PrinterSettings.FromPage = iFrom
+        prn.PrinterSettings.ToPage = iTo
+        Dim sPages = PrintedText(Sub() prn.PrintGruppi(DbPath)).Split(vbFormFeed).Where(Function(p) p.Trim() <> "").ToList()
+        Dim sBox = Run("pdftotext", "-bbox """ & IO.Directory.GetFiles(OutDir)(0) & """ -")
+        dHeadingY = Val(Text.RegularExpressions.Regex.Match(sBox, "yMin=""([\d.]+)""[^>]*>Gruppo:").Groups(1).Value)
+        Return sPages
+    End Function
+
+    <Fact>
+    Public Sub PrintGruppi_PrintsOnlyThePagesOfTheRange()
+        ' GITA on pages 1-2 and ROSSI on pages 3-4: each group's base columns, then its Listino/Retta
+        ' columns and its total.
+        MakeDb(DATI)
+        Dim dFirstY, dY As Double
+        Dim sPages = PrintedRange(1, 4, dFirstY)
+        Assert.Equal(4, sPages.Count)
+        Assert.Contains("Gruppo:ROSSI", sPages(2))
+        sPages = PrintedRange(3, 4, dY)
+        Assert.Equal(2, sPages.Count)
+        Assert.Contains("Gruppo:ROSSI", sPages(0))
+        Assert.DoesNotContain("GITA", String.Join("", sPages))
+        ' the headings laid out on the pages left out move nothing on the pages printed
+        Assert.Equal(dFirstY, dY)
+        ' a group running on from page 2 to pages 3 and 4
+        MakeDb(GRANDE)
+        sPages = PrintedRange(2, 4, dY)
+        Assert.Equal(3, sPages.Count)
+        Assert.Contains(Format(77D, "C"), sPages(2))
     End Sub
 
     Private Shared Function Carica(ByVal sArr As String, ByVal sPar As String, ByVal sGruppo As String, Optional ByRef tbGruppi As DataTable = Nothing, Optional ByRef dicDit As Dictionary(Of String, String) = Nothing, Optional ByRef dicAge As Dictionary(Of String, String) = Nothing) As DataTable
@@ -131,6 +169,11 @@ Public Class GruppiTests
         Dim tb = Carica("", "", "")
         Assert.Equal(17 * 10D + 3 * 10D, modDati.cCalcolaPreventivo(tb.Rows(0)))
         Assert.Equal(10D, modDati.cCalcolaPreventivo(tb.Rows(1)))
+    End Sub
+
+    <Fact>
+    Public Sub cCampoValuta_KeepsCentsAndLargeAmounts_NullIsZero()
+        Assert.Equal({12.5D, 40000D, 0D}, {modDati.cCampoValuta(12.5D), modDati.cCampoValuta(40000), modDati.cCampoValuta(DBNull.Value)})
     End Sub
 
 End Class

@@ -242,7 +242,7 @@ Partial Public Class clsPrinter
 
                 If Not PrinterSettings.PrintRange = PrintRange.SomePages Then
 
-                ElseIf Me.m_iTotalPages >= Me.m_iTotalPages Then
+                ElseIf Me.m_iTotalPages >= Me.m_iToPage Then
                     Exit Sub
                 End If
             Else
@@ -268,7 +268,9 @@ Partial Public Class clsPrinter
                 ' m_StrFormat is shared by every call, so the alignment is put back to Center
                 ' right after this line.
                 m_StrFormat.Alignment = StringAlignment.Near
-                e.Graphics.DrawString(sVal, m_tdbGrid.Font, New SolidBrush(m_tdbGrid.p_GridTextColor), m_Rect, m_StrFormat)
+                If (PrinterSettings.PrintRange <> PrintRange.SomePages) Or (m_iFromPage <= m_iTotalPages And m_iToPage >= m_iTotalPages) Then
+                    e.Graphics.DrawString(sVal, m_tdbGrid.Font, New SolidBrush(m_tdbGrid.p_GridTextColor), m_Rect, m_StrFormat)
+                End If
 
                 m_StrFormat.Alignment = StringAlignment.Center
 
@@ -289,7 +291,7 @@ Partial Public Class clsPrinter
                 If Me.m_OldIndex < m_tbGruppi.Rows.Count Then
                     If Not PrinterSettings.PrintRange = PrintRange.SomePages Then
 
-                    ElseIf Me.m_iTotalPages >= Me.m_iTotalPages Then
+                    ElseIf Me.m_iTotalPages >= Me.m_iToPage Then
                         Exit Sub
                     End If
                     m_bPrint = True
@@ -302,13 +304,14 @@ Partial Public Class clsPrinter
             End If
 
 SaltoPagina:
-            ' A page ends only when it is in the range. Otherwise the loop lays out the next
-            ' page on the same Graphics.
+            ' A page ends only when it is in the range. Otherwise the page is counted and the loop
+            ' lays out the next page on the same Graphics.
             If (PrinterSettings.PrintRange <> PrintRange.SomePages) Or (m_iFromPage <= m_iTotalPages And m_iToPage >= m_iTotalPages) Then
                 e.HasMorePages = True
 
                 Exit Do
             End If
+            m_iTotalPages += 1
 
 
         Loop
@@ -347,7 +350,7 @@ SaltoPagina:
         Try
 
             iTrovati = (From dtRow As DataRow In m_tbTmpSchede
-                        Where dtRow(field & sTempAge) <> 0 And dtRow(field & sTempAge) <> -2000000000
+                        Where Not IsDBNull(dtRow(field & sTempAge)) AndAlso dtRow(field & sTempAge) <> 0 AndAlso dtRow(field & sTempAge) <> -2000000000
                         Select dtRow).ToList.Count()
 
         Catch ex As Exception

@@ -265,13 +265,11 @@ Module modDati
     ''' <param name="Campo"></param>
     ''' <returns></returns>
     ''' <remarks>|Autore: |Data: 08/04/2010|Motivazione: |Autore: | Data: |Motivazione: | Codice Modifica: </remarks>
-    Public Function cCampoValuta(ByVal Campo As Object) As Short
+    Public Function cCampoValuta(ByVal Campo As Object) As Decimal
         If IsDBNull(Campo) Or IsNothing(Campo) Then
             cCampoValuta = 0
         Else
-            ' Convert.ToInt16 rounds to the nearest even number, so 2.5 gives 2 and 3.5 gives 4.
-            ' Values outside the Short range throw OverflowException.
-            cCampoValuta = Convert.ToInt16(CDec(Campo))
+            cCampoValuta = CDec(Campo)
         End If
     End Function
 
