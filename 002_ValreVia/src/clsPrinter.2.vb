@@ -219,14 +219,14 @@ NEWPAGE:
 
             myXfont = New XFont("Arial", 10, XFontStyleEx.Bold Or XFontStyleEx.Underline)
             'dimensiono il rettangolo
-            m_XRect.Width = TextRenderer.MeasureText(m_objToPrint.p_sIntestazioneLeft, Font).Width + 5
+            m_XRect.Width = TextRenderer.MeasureText(m_objToPrint.p_sAppartamento, Font).Width + 5
 
             'cambio formato perchè la stringa deve andare a capo e allargare il rettangolo
             m_sFormat.FormatFlags = StringFormatFlags.NoWrap Or StringFormatFlags.NoClip
             m_sFormat.Alignment = StringAlignment.Near
 
             'calcolo l'altezza per lo spazio del rettangolo
-            m_XRect.Height = TextRenderer.MeasureText(m_objToPrint.p_sIntestazioneLeft, Font).Height
+            m_XRect.Height = TextRenderer.MeasureText(m_objToPrint.p_sAppartamento, Font).Height
 
             m_XRect.X = m_NetPrinter.DefaultPageSettings.HardMarginX
             m_XRect.Y = m_iCurrY
@@ -234,7 +234,7 @@ NEWPAGE:
             'stampo
             xGraph.DrawString(m_objToPrint.p_sAppartamento, myXfont, XBrushes.Black, m_XRect, m_sXFormat)
 
-            m_iCurrY += m_Rect.Height + 30
+            m_iCurrY += m_XRect.Height + 30
 
         End If
 
@@ -503,7 +503,7 @@ NEWPAGE:
 
             ' Reserve space for three rows (title, headings, values) before starting, so the block
             ' is never split across pages.
-            If m_iCurrY + (m_TableCellHeight * 3) >= iGetPrinterHeight Then
+            If m_iCurrY + (m_TableCellHeight * 3) >= m_CurrentPage.Height.Point Then
                 'vado nella string di carta successiva e reinizializzo tutte le var
                 GoTo NEWPAGE
             End If
@@ -548,8 +548,9 @@ NEWPAGE:
         'print pie pagina
         m_iCurrY += m_XRect.Height + 30
 
-        ' All footer lines are joined only to measure their combined height, so the footer moves
-        ' to a new page as a whole.
+        ' The footer's height is the sum of its lines' heights, each measured as it is drawn
+        ' below (XGraphics measures joined lines as one), so the footer moves to a new page as a
+        ' whole.
         m_sToPrint = ""
         For Each objPie As clsValrolix.PiePagina In m_objToPrint.p_PiePagina
             m_sToPrint &= objPie.sStr & vbCrLf
@@ -559,7 +560,7 @@ NEWPAGE:
         myXfont = New XFont("Arial", 9, XFontStyleEx.Bold Or XFontStyleEx.Italic)
 
         'se è troppo piccola vado su
-        If m_iCurrY + xGraph.MeasureString(m_sToPrint, myXfont).Height >= iGetPrinterHeight Then
+        If m_iCurrY + m_objToPrint.p_PiePagina.Sum(Function(objPie) xGraph.MeasureString(objPie.sStr, myXfont).Height) >= m_CurrentPage.Height.Point Then
             'vado nella string di carta successiva e reinizializzo tutte le var
             GoTo NEWPAGE
         End If

@@ -44,7 +44,9 @@ Partial Public Class clsPrinter
                     ' Image.FromFile runs for every header drawn. A missing or unreadable file is
                     ' caught and the statement prints without the logo. The height zeroed in the
                     ' catch is replaced by the text measurement below.
-                    e.Graphics.DrawImage(Image.FromFile(m_ImagePath), m_Rect)
+                    Using imgLogo As Image = Image.FromFile(m_ImagePath)
+                        e.Graphics.DrawImage(imgLogo, m_Rect)
+                    End Using
                 Catch ex As Exception
                     m_Rect.Height = 0
                 End Try
@@ -428,6 +430,8 @@ Partial Public Class clsPrinter
                 'verifico se la Y corrente unita allatezza della tabella dovesse uscire dal foglio la incremento sulla pagina successiva
                 'ATTENZIONE - Un'altro modi di procedere sarebbe quello di NO Fare uscire l'altezzada margine inferiore e prendere il valore della pagina successiva "considerandolo" top margin
                 If (m_iCurrY + (m_TableCellHeight * 3)) >= Me.iGetPrinterHeight Then
+                    ' On a page outside the range, the loop goes round again to the next page.
+                    If Not m_bPrint Then Continue While
                     e.HasMorePages = True
                     Exit While
                 End If

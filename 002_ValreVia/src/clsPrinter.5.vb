@@ -92,7 +92,7 @@ Partial Public Class clsPrinter
                     ' Stampa barra verticale Destra
                     e.Graphics.DrawLine(Pens.Black, m_Rect.X + m_Rect.Width, m_Rect.Y, m_Rect.X + m_Rect.Width, m_Rect.Y + m_Rect.Height)
                     ' Bordo superiore
-                    e.Graphics.DrawLine(Pens.Black, m_Rect.X, m_Rect.Y, m_Rect.X, m_Rect.Y + m_Rect.Height)
+                    e.Graphics.DrawLine(Pens.Black, m_Rect.X, m_Rect.Y, m_Rect.X + m_Rect.Width, m_Rect.Y)
                     ' Bordo finale
                     e.Graphics.DrawLine(Pens.Black, m_Rect.X, m_Rect.Y + m_Rect.Height, m_Rect.X + m_Rect.Width, m_Rect.Y + m_Rect.Height)
 
@@ -157,7 +157,7 @@ Partial Public Class clsPrinter
                 ' Stampa barra verticale Destra
                 gfx.DrawLine(PdfSharp.Drawing.XPens.Black, CInt(m_XRect.X + m_XRect.Width), CInt(m_XRect.Y), CInt(m_XRect.X + m_XRect.Width), CInt(m_XRect.Y + m_XRect.Height))
                 ' Bordo superiore
-                gfx.DrawLine(PdfSharp.Drawing.XPens.Black, CInt(m_XRect.X), CInt(m_XRect.Y), CInt(m_XRect.X), CInt(m_XRect.Y + m_XRect.Height))
+                gfx.DrawLine(PdfSharp.Drawing.XPens.Black, CInt(m_XRect.X), CInt(m_XRect.Y), CInt(m_XRect.X + m_XRect.Width), CInt(m_XRect.Y))
                 ' Bordo finale
                 gfx.DrawLine(PdfSharp.Drawing.XPens.Black, CInt(m_XRect.X), CInt(m_XRect.Y + m_XRect.Height), CInt(m_XRect.X + m_XRect.Width), CInt(m_XRect.Y + m_XRect.Height))
 
@@ -266,8 +266,9 @@ Partial Public Class clsPrinter
 
         ' HEADER COLONNE 
         If m_bDebug Then MessageBox.Show("HEADER COLONNE")
-        m_iHGridColHeader = TextRenderer.MeasureText("3", New Font(m_tdbGrid.Font.Name, _
-                              m_tdbGrid.Font.Size, m_tdbGrid.Font.Style)).Height + 5
+        Using fntHeader As New Font(m_tdbGrid.Font.Name, m_tdbGrid.Font.Size, m_tdbGrid.Font.Style)
+            m_iHGridColHeader = TextRenderer.MeasureText("3", fntHeader).Height + 5
+        End Using
 
         ' NUMERO COLONNE PER PAGINA
         If m_bDebug Then MessageBox.Show("NUMERO PAGINE PER COLONNE")
