@@ -113,6 +113,17 @@ Public Class GridPrintTests
         Assert.DoesNotContain("Nota", sPages(1))
     End Sub
 
+    <Fact>
+    Public Sub PrintGrid_WrappedRecordThatDoesNotFitGoesWholeToTheNextPage()
+        ' each record on two lines, no column footers: 24 records fill a page, the 25th goes on
+        Dim prn = NewGrid(25, bWide:=True, bWrap:=True)
+        prn.GridFooterEnable(False)
+        Dim sPages = PrintedText(Sub() prn.PrintGrid()).Split(vbFormFeed)
+        Assert.Equal(2, sPages.Count(Function(p) p.Trim() <> ""))
+        Assert.Contains("Cliente 25", sPages(1))
+        Assert.DoesNotContain("Cliente 1 ", sPages(1))
+    End Sub
+
     Private Shared Function Rgb(wb As HSSFWorkbook, cell As ICell) As String
         Return String.Join(",", wb.GetCustomPalette().GetColor(cell.CellStyle.FillForegroundColor).GetTriplet())
     End Function

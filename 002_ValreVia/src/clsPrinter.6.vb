@@ -120,10 +120,11 @@ InizioPagina:
             For r As Integer = m_OldRowIndex To m_tdbGrid.Rows.Count - 1
                 m_iWSumCol = 0
                 If (m_tdbGrid.ColumnFooters) Then
-                    ' The page break is tested before the row is drawn, against the y reached so
-                    ' far. With column footers, room is kept for m_iPageCol footer lines, one per
-                    ' wrapped line of the footer row.
-                    If ((sumGridHeaderCol + m_iHGridColHeader * m_iPageCol) >= m_iHPrintableArea) Then
+                    ' The page break is tested before the record is drawn, against the y where
+                    ' its m_iPageCol lines would end, as BeginPrint counts the pages. With column
+                    ' footers, room is kept for m_iPageCol footer lines, one per wrapped line of
+                    ' the footer row.
+                    If ((sumGridHeaderCol + m_lstRowHeight(r) * m_iPageCol + m_iHGridColHeader * m_iPageCol) >= m_iHPrintableArea) Then
                         ' lastrowindex is the first row left for the next page. It is only set on
                         ' a break, so when all rows fit it keeps its earlier value.
                         lastrowindex = r
@@ -132,7 +133,7 @@ InizioPagina:
                     End If
                 Else
 
-                    If sumGridHeaderCol >= m_iHPrintableArea Then
+                    If sumGridHeaderCol + m_lstRowHeight(r) * m_iPageCol >= m_iHPrintableArea Then
                         lastrowindex = r
                         m_iHSumRow = 0
                         Exit For

@@ -26,19 +26,22 @@ Partial Public Class clsPrinter
         Points(2).Y = Rect.Y + Rect.Height
         Points(3).X = Rect.X + Rect.Width
         Points(3).Y = Rect.Y + Rect.Height
+        ' One pen serves every line of the cell and is released at the end.
+        Dim penLine As New Pen(m_clrColLIne)
         Select Case eBorderStyle
             Case BORDERSTYLE.STYLETOP
-                graph.DrawLine(New Pen(m_clrColLIne), Points(0), Points(2)) 'sx
-                graph.DrawLine(New Pen(m_clrColLIne), Points(0), Points(1)) 'up
-                graph.DrawLine(New Pen(m_clrColLIne), Points(1), Points(3)) 'dx
+                graph.DrawLine(penLine, Points(0), Points(2)) 'sx
+                graph.DrawLine(penLine, Points(0), Points(1)) 'up
+                graph.DrawLine(penLine, Points(1), Points(3)) 'dx
             Case BORDERSTYLE.STYLEONLYMID
-                graph.DrawLine(New Pen(m_clrColLIne), Points(0), Points(2)) 'sx
-                graph.DrawLine(New Pen(m_clrColLIne), Points(1), Points(3)) 'dx
+                graph.DrawLine(penLine, Points(0), Points(2)) 'sx
+                graph.DrawLine(penLine, Points(1), Points(3)) 'dx
             Case BORDERSTYLE.STYLEBOT
-                graph.DrawLine(New Pen(m_clrColLIne), Points(2), Points(0))
-                graph.DrawLine(New Pen(m_clrColLIne), Points(2), Points(3))
-                graph.DrawLine(New Pen(m_clrColLIne), Points(3), Points(1))
+                graph.DrawLine(penLine, Points(2), Points(0))
+                graph.DrawLine(penLine, Points(2), Points(3))
+                graph.DrawLine(penLine, Points(3), Points(1))
         End Select
+        penLine.Dispose()
     End Sub
 
     Private Function FormattedText(obValue As Object, sFormatLOWER As String) As String

@@ -47,7 +47,7 @@ Partial Public Class clsPrinter
         m_tdbGrid.Font = New Font(sGrdFontName, iGrdFontSize)
 
         m_tdbGrid.RowDivider.Color = m_tdbGrid.p_GridDivederColor
-        m_tdbGrid.Style.ForeColor = m_tdbGrid.Style.ForeColor
+        m_tdbGrid.Style.ForeColor = m_tdbGrid.p_GridTextColor
 
         'carica proprietà grid
         For I_SPLIT As Int16 = 0 To m_tdbGrid.Splits.Count - 1
@@ -193,9 +193,9 @@ Partial Public Class clsPrinter
             ' truncates the file. If the file is missing, a new workbook is used.
             If bAppend Then
                 If System.IO.File.Exists(sFilePath) Then
-                    Dim file_excel As New System.IO.FileStream(sFilePath, System.IO.FileMode.Open, System.IO.FileAccess.Read)
-                    filexls = New NPOI.HSSF.UserModel.HSSFWorkbook(file_excel)
-                    file_excel.Close()
+                    Using file_excel As New System.IO.FileStream(sFilePath, System.IO.FileMode.Open, System.IO.FileAccess.Read)
+                        filexls = New NPOI.HSSF.UserModel.HSSFWorkbook(file_excel)
+                    End Using
                 End If
             End If
 
@@ -261,6 +261,8 @@ Partial Public Class clsPrinter
 
                 ' The first sheet row of each block is the caption, so every data-row index below
                 ' subtracts m_OldRowIndex and 1, and the block ends on row m_OldRowIndex + Rows.Count.
+                ' Hidden columns take no cell, so the last cell of a row is the last visible column.
+                Dim iLastCellIndex As Integer = Enumerable.Range(0, objTdbGridXLS.GetDispColCount).Count(Function(i) objTdbGridXLS.ColVisible(i)) - 1
                 For iRow As Integer = m_OldRowIndex To m_OldRowIndex + objTdbGridXLS.Rows.Count
 
                     Dim rowCurrent As NPOI.SS.UserModel.IRow = sheetEX.CreateRow(iRow)
@@ -290,7 +292,7 @@ Partial Public Class clsPrinter
                                 'carica la riga della grid
                                 If iRow - m_OldRowIndex - 1 = objTdbGridXLS.RowCount - 1 Then
                                     'ultima riga della grid carica l'ultimo stile
-                                    If iCellIndex = objTdbGridXLS.GetDispColCount - 1 Then
+                                    If iCellIndex = iLastCellIndex Then
                                         ' The last-row test comes before the first-row test, so a
                                         ' grid with a single data row gets the last-row styles.
                                         ' Even rows use styles 1 to 8 and 17, odd rows use 9 to 16
@@ -316,7 +318,7 @@ Partial Public Class clsPrinter
 
                                 ElseIf iRow - m_OldRowIndex - 1 = 0 Then
                                     'carica la prima riga della grid
-                                    If iCellIndex = objTdbGridXLS.GetDispColCount - 1 Then
+                                    If iCellIndex = iLastCellIndex Then
                                         If (iRow - m_OldRowIndex - 1) Mod 2 = 0 Then
                                             Styleindex = 4 'first row even right cell style
                                         Else
@@ -337,7 +339,7 @@ Partial Public Class clsPrinter
                                     End If
                                 Else
                                     'caso righe centrali della grid
-                                    If iCellIndex = objTdbGridXLS.GetDispColCount - 1 Then
+                                    If iCellIndex = iLastCellIndex Then
                                         If (iRow - m_OldRowIndex - 1) Mod 2 = 0 Then
                                             Styleindex = 5  'center row even right cell style 
                                         Else

@@ -134,11 +134,13 @@ Partial Public Class clsPrinter
         ' takes the last-row branch. With an empty grid, RowCount - 1 is -1, so row -1 takes the
         ' last-row branch instead of Case -1. In a single-column grid, column 0 takes the
         ' last-column branch.
+        ' iCol counts visible columns only, so the last column is the last visible one.
+        Dim iLastCellIndex As Integer = Enumerable.Range(0, tdbGrid.GetDispColCount).Count(Function(i) tdbGrid.ColVisible(i)) - 1
         Select Case iRow
             Case tdbGrid.RowCount - 1
                 Select Case iCol
-                    Case tdbGrid.GetDispColCount - 1
-                        m_lstCellStyle(0).RightBorderColor = COLORDIVIDER
+                    Case iLastCellIndex
+                        m_lstCellStyle(0).LeftBorderColor = COLORDIVIDER
                         m_lstCellStyle(0).TopBorderColor = COLORDIVIDER
                     Case 0
                         m_lstCellStyle(0).RightBorderColor = COLORDIVIDER
@@ -150,7 +152,7 @@ Partial Public Class clsPrinter
                 End Select
             Case 0
                 Select Case iCol
-                    Case tdbGrid.GetDispColCount - 1
+                    Case iLastCellIndex
                         m_lstCellStyle(0).BottomBorderColor = COLORDIVIDER
                         m_lstCellStyle(0).LeftBorderColor = COLORDIVIDER
                     Case 0
@@ -168,7 +170,7 @@ Partial Public Class clsPrinter
                 m_lstCellStyle(0).LeftBorderColor = 8
             Case Else
                 Select Case iCol
-                    Case tdbGrid.GetDispColCount - 1
+                    Case iLastCellIndex
                         m_lstCellStyle(0).BottomBorderColor = COLORDIVIDER
                         m_lstCellStyle(0).LeftBorderColor = COLORDIVIDER
                         m_lstCellStyle(0).TopBorderColor = COLORDIVIDER

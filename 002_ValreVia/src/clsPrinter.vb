@@ -352,6 +352,7 @@ Partial Public Class clsPrinter
         PrintPreview.ShowInTaskbar = True
         PrintPreview.Capture = True
         PrintPreview.ShowDialog()
+        PrintPreview.Dispose()
 
     End Sub
 
