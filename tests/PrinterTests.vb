@@ -124,9 +124,7 @@ Public Class PrinterTests
     Public Sub PrintValrolixPDF_MovesALongFooterToTheNextPage()
         Dim obj = Statement("LIQ1", 2)
         For i = 1 To 50 : obj.p_PiePagina.Add(New clsValrolix.PiePagina With {.sStr = "Nota " & i}) : Next
-        Dim sPath = IO.Path.GetTempFileName()
-        NewPrinter().PrintValrolixPDF(sPath, obj, False, "")
-        Dim sPages = PdfText(sPath).Split(ChrW(12)).Where(Function(p) p.Trim <> "").ToList()
+        Dim sPages = Pdf(obj, False).Split(ChrW(12)).Where(Function(p) p.Trim <> "").ToList()
         Assert.Equal(2, sPages.Count)
         Assert.Equal({1, 0}, sPages.Select(Function(p) p.Split({"Totale Da Liq"}, StringSplitOptions.None).Length - 1))
         InOrder(sPages(1), "Grazie", "Nota 1", "Nota 50")

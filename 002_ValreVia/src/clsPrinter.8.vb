@@ -261,8 +261,7 @@ Partial Public Class clsPrinter
 
                 ' The first sheet row of each block is the caption, so every data-row index below
                 ' subtracts m_OldRowIndex and 1, and the block ends on row m_OldRowIndex + Rows.Count.
-                ' Hidden columns take no cell, so the last cell of a row is the last visible column.
-                Dim iLastCellIndex As Integer = Enumerable.Range(0, objTdbGridXLS.GetDispColCount).Count(Function(i) objTdbGridXLS.ColVisible(i)) - 1
+                Dim iLastCellIndex As Integer = iLastVisibleCellIndex(objTdbGridXLS)
                 For iRow As Integer = m_OldRowIndex To m_OldRowIndex + objTdbGridXLS.Rows.Count
 
                     Dim rowCurrent As NPOI.SS.UserModel.IRow = sheetEX.CreateRow(iRow)

@@ -105,6 +105,11 @@ Partial Public Class clsPrinter
         Next
     End Sub
 
+    ''' <summary>Hidden columns take no cell in the sheet, so the last cell is the last visible column.</summary>
+    Private Function iLastVisibleCellIndex(ByVal tdbGrid As clsTdbGridNet) As Integer
+        Return Enumerable.Range(0, tdbGrid.GetDispColCount).Count(Function(i) tdbGrid.ColVisible(i)) - 1
+    End Function
+
     ''' <summary>
     ''' Gives the position in m_lstCellStyle of a style for the cell at iRow, iCol. The style
     ''' combines borders by grid position, alternating fill, column alignment, data format and
@@ -135,7 +140,7 @@ Partial Public Class clsPrinter
         ' last-row branch instead of Case -1. In a single-column grid, column 0 takes the
         ' last-column branch.
         ' iCol counts visible columns only, so the last column is the last visible one.
-        Dim iLastCellIndex As Integer = Enumerable.Range(0, tdbGrid.GetDispColCount).Count(Function(i) tdbGrid.ColVisible(i)) - 1
+        Dim iLastCellIndex As Integer = iLastVisibleCellIndex(tdbGrid)
         Select Case iRow
             Case tdbGrid.RowCount - 1
                 Select Case iCol
