@@ -12,7 +12,7 @@ Public Class GridPrintTests
     ''' Two splits (a third of four wide notes with bWide), iRows bookings, a red cell on row 1 and
     ''' a yellow one on the last row, column footers.
     ''' </summary>
-    Private Shared Function NewGrid(iRows As Integer, Optional bWide As Boolean = False, Optional bWrap As Boolean = False, Optional bLandscape As Boolean = False) As Object
+    Private Shared Function NewGrid(iRows As Integer, Optional bWide As Boolean = False, Optional bWrap As Boolean = False, Optional bLandscape As Boolean = False, Optional bAutoHeight As Boolean = False) As Object
         Dim prn As Object = New ValreVia.clsPrinter
         prn.ClearGrid()
         For Each s In {"Titolo", "Elenco prenotazioni", "Stagione 2024"} : prn.PrintGridHeaderRowTextAdd(s) : Next
@@ -28,7 +28,7 @@ Public Class GridPrintTests
             prn.SplitAdd("Altro")
             For i = 1 To 4 : prn.GridColAdd("Nota " & i, 150) : Next
         End If
-        prn.GridCaricaGrafica("", False, bWrap, False, bLandscape, &H808080, &HFFFFFF, &H804000, 0, &HF0F0F0, &HFFFFFF, "Arial", 9)
+        prn.GridCaricaGrafica("", False, bWrap, bAutoHeight, bLandscape, &H808080, &HFFFFFF, &H804000, 0, &HF0F0F0, &HFFFFFF, "Arial", 9)
         prn.GridRowsAdd(iRows)
         For r = 0 To iRows - 1
             prn.GridCellValue(r, 0) = "Cliente " & (r + 1)
@@ -122,6 +122,22 @@ Public Class GridPrintTests
         Assert.Equal(2, sPages.Count(Function(p) p.Trim() <> ""))
         Assert.Contains("Cliente 25", sPages(1))
         Assert.DoesNotContain("Cliente 1 ", sPages(1))
+    End Sub
+
+    <Fact>
+    Public Sub PrintGrid_RowTallerThanThePageHasAPageToItself()
+        ' with the row height taken from the texts, a note of 80 lines is taller than a page,
+        ' printed column by column and with each record on two lines
+        For Each bWrap In {False, True}
+            Dim prn = NewGrid(3, bWide:=bWrap, bWrap:=bWrap, bAutoHeight:=True)
+            prn.GridCellValue(1, 0) = String.Join(vbCrLf, Enumerable.Range(1, 80).Select(Function(i) "riga " & i))
+            Dim sPages = PrintedText(Sub() prn.PrintGrid()).Split(vbFormFeed).Where(Function(p) p.Trim() <> "").ToList()
+            Assert.Equal(3, sPages.Count)
+            Assert.Contains("Cliente 1 ", sPages(0))
+            Assert.Contains("riga 1", sPages(1))
+            Assert.DoesNotContain("Cliente 3", sPages(1))
+            Assert.Contains("Cliente 3", sPages(2))
+        Next
     End Sub
 
     Private Shared Function Rgb(wb As HSSFWorkbook, cell As ICell) As String

@@ -155,7 +155,7 @@ NEWPAGE:
             m_xTxFormatter.Alignment = XParagraphAlignment.Center
             m_xTxFormatter.DrawString(m_objToPrint.p_sUnderImage, myXfont, XBrushes.Black, m_XRect, XStringFormat.TopLeft)
 
-            m_iCurrY = m_XRect.Height
+            m_iCurrY = m_XRect.Y
 
             m_iCurrY += m_XRect.Height + 30
 
@@ -212,7 +212,7 @@ NEWPAGE:
             If (m_XRect.Height > m_RightHeight) Then
                 m_iCurrY += m_XRect.Height + 30
             Else
-                m_iCurrY += m_RightHeight
+                m_iCurrY += m_RightHeight + 30
             End If
 
             ImpostaFont("Arial", 10, True, False, True)

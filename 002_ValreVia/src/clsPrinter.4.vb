@@ -95,7 +95,7 @@ Partial Public Class clsPrinter
                 'metto i dati in stampa
                 If m_bPrint Then e.Graphics.DrawString(m_objToPrint.p_sIntestazioneLeft, Font, Brushes.Black, m_Rect, m_sFormat)
                 'faccio in modo di prendere in considerazione il valore maggiore in altezza tra la parta dx e sx
-                If m_Rect.Height > m_RightHeight Then m_iCurrY += m_Rect.Height + 30 Else m_iCurrY += m_RightHeight
+                If m_Rect.Height > m_RightHeight Then m_iCurrY += m_Rect.Height + 30 Else m_iCurrY += m_RightHeight + 30
 
                 ImpostaFont("Arial", 10, True, , True)
                 m_Rect.Width = e.Graphics.MeasureString(m_objToPrint.p_sAppartamento, Font).Width + 5 'aggiungo 5 per fare in modo che non considerare il bordo che causava l'andata a capo

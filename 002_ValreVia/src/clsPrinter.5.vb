@@ -380,8 +380,9 @@ Partial Public Class clsPrinter
             If iHRow >= (m_iHPrintableArea - IIf(m_tdbGrid.ColumnFooters = True, iHGridCol * 2, iHGridCol)) Then
                 ' Stepping idx back makes the row that overflowed count again on the next page.
                 ' Example: area 1000 and header 20 give a limit of 980, or 960 when column footers
-                ' are shown.
-                idx -= 1
+                ' are shown. A row taller than the limit by itself is not stepped back: it has
+                ' the page to itself, as PrintPage draws it.
+                If iHRow > m_lstRowHeight(idx) * IIf(m_tdbGrid.p_bStampaColonnePiuRighe, m_iPageCol, 1) Then idx -= 1
                 m_iPageRow += 1
                 iHRow = 0
             End If

@@ -123,8 +123,9 @@ InizioPagina:
                     ' The page break is tested before the record is drawn, against the y where
                     ' its m_iPageCol lines would end, as BeginPrint counts the pages. With column
                     ' footers, room is kept for m_iPageCol footer lines, one per wrapped line of
-                    ' the footer row.
-                    If ((sumGridHeaderCol + m_lstRowHeight(r) * m_iPageCol + m_iHGridColHeader * m_iPageCol) >= m_iHPrintableArea) Then
+                    ' the footer row. The page's first record is always drawn, so one taller
+                    ' than the page has a page to itself.
+                    If r > m_OldRowIndex AndAlso ((sumGridHeaderCol + m_lstRowHeight(r) * m_iPageCol + m_iHGridColHeader * m_iPageCol) >= m_iHPrintableArea) Then
                         ' lastrowindex is the first row left for the next page. It is only set on
                         ' a break, so when all rows fit it keeps its earlier value.
                         lastrowindex = r
@@ -133,7 +134,7 @@ InizioPagina:
                     End If
                 Else
 
-                    If sumGridHeaderCol + m_lstRowHeight(r) * m_iPageCol >= m_iHPrintableArea Then
+                    If r > m_OldRowIndex AndAlso sumGridHeaderCol + m_lstRowHeight(r) * m_iPageCol >= m_iHPrintableArea Then
                         lastrowindex = r
                         m_iHSumRow = 0
                         Exit For
@@ -514,17 +515,17 @@ InizioPagina:
                 For r As Integer = Me.m_OldRowIndex To m_tdbGrid.Rows.Count - 1
                     If m_bDebug Then MessageBox.Show("STAMPO CELLA COLONNA " & c & " RIGA " & r)
                     ' Unlike wrap mode, the row's height is added before the test, so a row is
-                    ' drawn only if it ends inside the area. Room is kept for the header and, with
-                    ' footers, one footer line.
+                    ' drawn only if it ends inside the area, or if it is the page's first row. Room
+                    ' is kept for the header and, with footers, one footer line.
                     m_iHSumRow += CInt(m_lstRowHeight(r))
                     If m_tdbGrid.ColumnFooters Then
-                        If (m_iHSumRow + (m_iHGridColHeader * 2)) >= m_iHPrintableArea Then
+                        If r > Me.m_OldRowIndex AndAlso (m_iHSumRow + (m_iHGridColHeader * 2)) >= m_iHPrintableArea Then
                             lastrowindex = r
                             m_iHSumRow = 0
                             Exit For
                         End If
                     Else
-                        If (m_iHSumRow + m_iHGridColHeader) >= m_iHPrintableArea Then
+                        If r > Me.m_OldRowIndex AndAlso (m_iHSumRow + m_iHGridColHeader) >= m_iHPrintableArea Then
                             lastrowindex = r
                             m_iHSumRow = 0
                             Exit For

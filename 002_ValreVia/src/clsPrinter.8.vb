@@ -41,7 +41,9 @@ Partial Public Class clsPrinter
         m_tdbGrid.CaptionStyle.ForeColor = Color.White
 
         'Carica il rowheigth
-        m_tdbGrid.RowHeight = MeasureText("L", New Font(sGrdFontName, iGrdFontSize)).Height
+        Using fntMisura As New Font(sGrdFontName, iGrdFontSize)
+            m_tdbGrid.RowHeight = MeasureText("L", fntMisura).Height
+        End Using
         ' The row height above is measured from the same font name and size, so the rows fit one
         ' line of this font.
         m_tdbGrid.Font = New Font(sGrdFontName, iGrdFontSize)

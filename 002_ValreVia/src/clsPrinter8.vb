@@ -67,7 +67,9 @@ Partial Public Class clsPrinter
                     If Len(sIntestGruppo) > 0 Or Len(sVoucher) > 0 Then
                         sVal &= sIntestGruppo & " N. Voucher: " & sVoucher
                     End If
-                    e.Graphics.DrawString(sVal, New Font("Arial", 12), Brushes.Black, m_Rect, m_StrFormat)
+                    Using fntGruppo As New Font("Arial", 12)
+                        e.Graphics.DrawString(sVal, fntGruppo, Brushes.Black, m_Rect, m_StrFormat)
+                    End Using
                 End If
                 ' Moves the origin below the heading so iTop stays 0-based for the grid. The
                 ' shift applies only when a heading was handled on this page.
@@ -134,10 +136,12 @@ Partial Public Class clsPrinter
                             'inizio a scrivere 
                             m_Rect = New Rectangle(CInt(m_iWSumCol - arColumn.Value), iTop, arColumn.Value, m_iHGridColHeader)
 
-                            'disegno riquadro intestazione
-                            e.Graphics.FillRectangle(New SolidBrush(m_tdbGrid.p_GridHeaderTextBackColor), m_Rect)
-                            'stampo intestazione in grassetto con caratteri + grandi 
-                            e.Graphics.DrawString(arColumn.Key, m_tdbGrid.Font, New SolidBrush(m_tdbGrid.p_GridHeaderTextColor), m_Rect, m_StrFormat)
+                            Using brFondo As New SolidBrush(m_tdbGrid.p_GridHeaderTextBackColor), brTesto As New SolidBrush(m_tdbGrid.p_GridHeaderTextColor)
+                                'disegno riquadro intestazione
+                                e.Graphics.FillRectangle(brFondo, m_Rect)
+                                'stampo intestazione in grassetto con caratteri + grandi 
+                                e.Graphics.DrawString(arColumn.Key, m_tdbGrid.Font, brTesto, m_Rect, m_StrFormat)
+                            End Using
                             System.Windows.Forms.ControlPaint.DrawBorder(e.Graphics, m_Rect, Color.LightGray, ButtonBorderStyle.Outset)
                         End If
                         ' Rows start just under this column's header cell.
@@ -199,12 +203,18 @@ Partial Public Class clsPrinter
                                 ' The colours alternate on the row index within the group's
                                 ' own table, not on the position on the page.
                                 If iRow Mod 2 = 0 Then
-                                    e.Graphics.FillRectangle(New SolidBrush(m_tdbGrid.p_EvenRowColor), m_Rect)
+                                    Using brRiga As New SolidBrush(m_tdbGrid.p_EvenRowColor)
+                                        e.Graphics.FillRectangle(brRiga, m_Rect)
+                                    End Using
                                 Else
-                                    e.Graphics.FillRectangle(New SolidBrush(m_tdbGrid.p_OddRowColor), m_Rect)
+                                    Using brRiga As New SolidBrush(m_tdbGrid.p_OddRowColor)
+                                        e.Graphics.FillRectangle(brRiga, m_Rect)
+                                    End Using
                                 End If
                                 'disegno il cotorno intorno al label che metteremo come campo
-                                e.Graphics.DrawString(sValPax, m_tdbGrid.Font, New SolidBrush(m_tdbGrid.p_GridTextColor), m_Rect, m_StrFormat)
+                                Using brTesto As New SolidBrush(m_tdbGrid.p_GridTextColor)
+                                    e.Graphics.DrawString(sValPax, m_tdbGrid.Font, brTesto, m_Rect, m_StrFormat)
+                                End Using
                                 System.Windows.Forms.ControlPaint.DrawBorder(e.Graphics, m_Rect, m_tdbGrid.p_GridDivederColor, ButtonBorderStyle.Solid)
                             End If
                             iTop += m_iSingleRowHeight
@@ -269,7 +279,9 @@ Partial Public Class clsPrinter
                 ' right after this line.
                 m_StrFormat.Alignment = StringAlignment.Near
                 If (PrinterSettings.PrintRange <> PrintRange.SomePages) Or (m_iFromPage <= m_iTotalPages And m_iToPage >= m_iTotalPages) Then
-                    e.Graphics.DrawString(sVal, m_tdbGrid.Font, New SolidBrush(m_tdbGrid.p_GridTextColor), m_Rect, m_StrFormat)
+                    Using brTesto As New SolidBrush(m_tdbGrid.p_GridTextColor)
+                        e.Graphics.DrawString(sVal, m_tdbGrid.Font, brTesto, m_Rect, m_StrFormat)
+                    End Using
                 End If
 
                 m_StrFormat.Alignment = StringAlignment.Center
