@@ -202,17 +202,9 @@ Partial Public Class clsPrinter
                                 m_Rect = New Rectangle(CInt(m_iWSumCol - arColumn.Value), iTop, arColumn.Value, m_iHGridColHeader)
                                 ' The colours alternate on the row index within the group's
                                 ' own table, not on the position on the page.
-                                If iRow Mod 2 = 0 Then
-                                    Using brRiga As New SolidBrush(m_tdbGrid.p_EvenRowColor)
-                                        e.Graphics.FillRectangle(brRiga, m_Rect)
-                                    End Using
-                                Else
-                                    Using brRiga As New SolidBrush(m_tdbGrid.p_OddRowColor)
-                                        e.Graphics.FillRectangle(brRiga, m_Rect)
-                                    End Using
-                                End If
-                                'disegno il cotorno intorno al label che metteremo come campo
-                                Using brTesto As New SolidBrush(m_tdbGrid.p_GridTextColor)
+                                Using brRiga As New SolidBrush(If(iRow Mod 2 = 0, m_tdbGrid.p_EvenRowColor, m_tdbGrid.p_OddRowColor)), brTesto As New SolidBrush(m_tdbGrid.p_GridTextColor)
+                                    e.Graphics.FillRectangle(brRiga, m_Rect)
+                                    'disegno il cotorno intorno al label che metteremo come campo
                                     e.Graphics.DrawString(sValPax, m_tdbGrid.Font, brTesto, m_Rect, m_StrFormat)
                                 End Using
                                 System.Windows.Forms.ControlPaint.DrawBorder(e.Graphics, m_Rect, m_tdbGrid.p_GridDivederColor, ButtonBorderStyle.Solid)
