@@ -202,8 +202,7 @@ Public Class clsTdbGridNet
             If iWidth > 0 Then
                 ' iWidth is a width in characters, turned into pixels here. Passing 0 or omitting
                 ' it autosizes the column instead.
-                Dim width As Integer = rConvertWidth(iWidth)
-                .Width = width
+                .Width = rConvertWidth(iWidth)
             Else
                 .AutoSize()
             End If
@@ -300,8 +299,7 @@ Public Class clsTdbGridNet
             End If
 
             If iWidth > 0 Then
-                Dim width As Integer = rConvertWidth(iWidth)
-                .Width = width
+                .Width = rConvertWidth(iWidth)
             Else
                 .AutoSize()
             End If
@@ -350,7 +348,6 @@ Public Class clsTdbGridNet
     Public Sub GrdColAddCOM(ByVal sColumn As String, Optional ByVal iWidth As Integer = Nothing, Optional iSize As Integer = 0, Optional Alignment As C1.Win.C1TrueDBGrid.AlignHorzEnum = C1.Win.C1TrueDBGrid.AlignHorzEnum.Near, Optional ByVal bVisible As Boolean = True, Optional bLocked As Boolean = False, Optional ByVal lPresentation As C1.Win.C1TrueDBGrid.PresentationEnum = C1.Win.C1TrueDBGrid.PresentationEnum.Normal, Optional bButton As Boolean = False, Optional bButtonText As Boolean = False, Optional sNumberFormat As String = "",
                             Optional iFooterBackColor As Integer = &H80000005, Optional iColDividerStyle As Integer = -1,
                             Optional iDividerColor As Integer = &H80000005, Optional iBackColor As Integer = &H80000005, Optional bBold As Boolean = False, Optional sFontFamily As String = "", Optional siFontSize As Single = -1, Optional iForeColor As Integer = &H80000005, Optional iFooterForeColor As Integer = &H80000005)
-        Dim oTable As DataTable = Me.DataSource
         Dim oCol As C1.Win.C1TrueDBGrid.C1DataColumn
 
         oCol = New C1.Win.C1TrueDBGrid.C1DataColumn
@@ -475,8 +472,7 @@ Public Class clsTdbGridNet
                 .ButtonAlways = bButton
             End If
             If iWidth > 0 Then
-                Dim width As Integer = rConvertWidth(iWidth)
-                .Width = width
+                .Width = rConvertWidth(iWidth)
             Else
                 .AutoSize()
             End If
@@ -712,8 +708,6 @@ Public Class clsTdbGridNet
             Me.RowHeight = TextRenderer.MeasureText("L", Me.Font).Height
             Me.RowDivider.Color = p_GridDivederColor
 
-            Me.RowDivider.Color = p_GridDivederColor
-
             Dim i As Int16
             Dim j As Int16
 
@@ -843,7 +837,7 @@ Public Class clsTdbGridNet
     Public Property ColFont(iCol As Integer, Optional bBold As Boolean = False, Optional sFamilyName As String = "", Optional siSize As Single = -1, Optional iSplit As Integer = 0) As Font
         Get
             ' Finds the display column in split iSplit that is bound to data column iCol.
-            Dim obDispCol As C1.Win.C1TrueDBGrid.C1DisplayColumn = (From x In Me.Splits(iSplit).DisplayColumns Select DispCol = CType(x, C1.Win.C1TrueDBGrid.C1DisplayColumn) Where DispCol.DataColumn.Equals(Me.Columns(iCol))).Select(Function(x) x).FirstOrDefault()
+            Dim obDispCol As C1.Win.C1TrueDBGrid.C1DisplayColumn = (From x In Me.Splits(iSplit).DisplayColumns Select DispCol = CType(x, C1.Win.C1TrueDBGrid.C1DisplayColumn) Where DispCol.DataColumn.Equals(Me.Columns(iCol))).FirstOrDefault()
 
             'logica in italiano    {Seleziona DispColl dallo "Split" della griglia, li assegni a "CellFont", dove  "CellFont.DataColumn.Equals(Me.Columns[]"}                  
             Return obDispCol.Style.Font
@@ -884,7 +878,7 @@ Public Class clsTdbGridNet
                 End If
             End If
 
-            Dim DispColFound As C1.Win.C1TrueDBGrid.C1DisplayColumn = (From x In Me.Splits(iSplit).DisplayColumns Select DispCol = CType(x, C1.Win.C1TrueDBGrid.C1DisplayColumn) Where DispCol.DataColumn.Equals(Me.Columns(iCol))).Select(Function(x) x).FirstOrDefault()
+            Dim DispColFound As C1.Win.C1TrueDBGrid.C1DisplayColumn = (From x In Me.Splits(iSplit).DisplayColumns Select DispCol = CType(x, C1.Win.C1TrueDBGrid.C1DisplayColumn) Where DispCol.DataColumn.Equals(Me.Columns(iCol))).FirstOrDefault()
 
             'logica in italiano    {Seleziona DispColl dallo "Split" della griglia, li assegni a "CellFont", dove  "CellFont.DataColumn.Equals(Me.Columns[]"} 
 
@@ -896,22 +890,18 @@ Public Class clsTdbGridNet
 
     Public Property ColWidth(iColInd As Integer) As Integer
         Get
-            Dim spl As C1.Win.C1TrueDBGrid.C1DisplayColumn = Me.Splits(0).DisplayColumns(Me.Columns(iColInd))
-            Return spl.Width
+            Return Me.Splits(0).DisplayColumns(Me.Columns(iColInd)).Width
         End Get
         Set(iColWidth As Integer)
-            Dim spl As C1.Win.C1TrueDBGrid.C1DisplayColumn = Me.Splits(0).DisplayColumns(Me.Columns(iColInd))
-            spl.Width = iColWidth
+            Me.Splits(0).DisplayColumns(Me.Columns(iColInd)).Width = iColWidth
         End Set
     End Property
     Public Property ColWidth(sColName As String, Optional iSplit As Integer = 0) As Integer
         Get
-            Dim spl As C1.Win.C1TrueDBGrid.C1DisplayColumn = Me.Splits(iSplit).DisplayColumns(Me.Columns(sColName))
-            Return spl.Width
+            Return Me.Splits(iSplit).DisplayColumns(Me.Columns(sColName)).Width
         End Get
         Set(iColWidth As Integer)
-            Dim spl As C1.Win.C1TrueDBGrid.C1DisplayColumn = Me.Splits(iSplit).DisplayColumns(Me.Columns(sColName))
-            spl.Width = iColWidth
+            Me.Splits(iSplit).DisplayColumns(Me.Columns(sColName)).Width = iColWidth
         End Set
     End Property
 
@@ -939,50 +929,41 @@ Public Class clsTdbGridNet
     End Property
     Public Property ColForecolor(iColInd As Integer, Optional iSplit As Integer = 0) As System.Drawing.Color
         Get
-            Dim spl As C1.Win.C1TrueDBGrid.C1DisplayColumn = Me.Splits(iSplit).DisplayColumns(Me.Columns(iColInd))
-            Return spl.Style.ForeColor
+            Return Me.Splits(iSplit).DisplayColumns(Me.Columns(iColInd)).Style.ForeColor
         End Get
         Set(clrColor As System.Drawing.Color)
-            Dim spl As C1.Win.C1TrueDBGrid.C1DisplayColumn = Me.Splits(iSplit).DisplayColumns(Me.Columns(iColInd))
-            spl.Style.ForeColor = clrColor
+            Me.Splits(iSplit).DisplayColumns(Me.Columns(iColInd)).Style.ForeColor = clrColor
         End Set
     End Property
 
     Public Property ColFooterForeColor(iColInd As Integer, Optional iSplit As Integer = 0) As System.Drawing.Color
         Get
-            Dim spl As C1.Win.C1TrueDBGrid.C1DisplayColumn = Me.Splits(iSplit).DisplayColumns(Me.Columns(iColInd))
-            Return spl.FooterStyle.ForeColor
+            Return Me.Splits(iSplit).DisplayColumns(Me.Columns(iColInd)).FooterStyle.ForeColor
         End Get
         Set(FooterForeColor As System.Drawing.Color)
-            Dim spl As C1.Win.C1TrueDBGrid.C1DisplayColumn = Me.Splits(iSplit).DisplayColumns(Me.Columns(iColInd))
-            spl.FooterStyle.ForeColor = FooterForeColor
+            Me.Splits(iSplit).DisplayColumns(Me.Columns(iColInd)).FooterStyle.ForeColor = FooterForeColor
         End Set
     End Property
     Public Property ColFooterBackColor(iColInd As Integer) As System.Drawing.Color
         Get
-            Dim spl As C1.Win.C1TrueDBGrid.C1DisplayColumn = Me.Splits(0).DisplayColumns(Me.Columns(iColInd))
-            Return spl.FooterStyle.BackColor
+            Return Me.Splits(0).DisplayColumns(Me.Columns(iColInd)).FooterStyle.BackColor
         End Get
         Set(FooterBackColor As System.Drawing.Color)
-            Dim spl As C1.Win.C1TrueDBGrid.C1DisplayColumn = Me.Splits(0).DisplayColumns(Me.Columns(iColInd))
-            spl.FooterStyle.BackColor = FooterBackColor
+            Me.Splits(0).DisplayColumns(Me.Columns(iColInd)).FooterStyle.BackColor = FooterBackColor
         End Set
     End Property
     Public Property ColFooterFont(iColInd As Integer) As Font
         Get
-            Dim spl As C1.Win.C1TrueDBGrid.C1DisplayColumn = Me.Splits(0).DisplayColumns(Me.Columns(iColInd))
-            Return spl.FooterStyle.Font
+            Return Me.Splits(0).DisplayColumns(Me.Columns(iColInd)).FooterStyle.Font
         End Get
         Set(FooterFont As Font)
-            Dim spl As C1.Win.C1TrueDBGrid.C1DisplayColumn = Me.Splits(0).DisplayColumns(Me.Columns(iColInd))
-            spl.FooterStyle.Font = FooterFont
+            Me.Splits(0).DisplayColumns(Me.Columns(iColInd)).FooterStyle.Font = FooterFont
         End Set
     End Property
 
     Public ReadOnly Property GetDataColFromDispCol(iColInd As Integer, Optional iSplit As Integer = 0) As C1.Win.C1TrueDBGrid.C1DataColumn
         Get
-            Dim spl As C1.Win.C1TrueDBGrid.C1DisplayColumn = Me.Splits(iSplit).DisplayColumns(iColInd)
-            Return spl.DataColumn
+            Return Me.Splits(iSplit).DisplayColumns(iColInd).DataColumn
         End Get
     End Property
 
@@ -1014,61 +995,51 @@ Public Class clsTdbGridNet
     ''' <param name="bVisible">Settare a false per rendere la colonna invisibile e quindi non utilizzabile l'utente</param>
     Public Property ColVisible(dtCol As C1.Win.C1TrueDBGrid.C1DataColumn) As Boolean
         Get
-            Dim spl As C1.Win.C1TrueDBGrid.C1DisplayColumn = Me.Splits(0).DisplayColumns(dtCol)
-            Return spl.Visible
+            Return Me.Splits(0).DisplayColumns(dtCol).Visible
         End Get
         Set(bVisible As Boolean)
-            Dim spl As C1.Win.C1TrueDBGrid.C1DisplayColumn = Me.Splits(0).DisplayColumns(dtCol)
-            spl.Visible = bVisible
+            Me.Splits(0).DisplayColumns(dtCol).Visible = bVisible
         End Set
     End Property
 
     Public Property ColVisible(sColName As String) As Boolean
         Get
-            Dim spl As C1.Win.C1TrueDBGrid.C1DisplayColumn = Me.Splits(0).DisplayColumns(Me.Columns(sColName))
-            Return spl.Visible
+            Return Me.Splits(0).DisplayColumns(Me.Columns(sColName)).Visible
         End Get
         Set(bVisible As Boolean)
-            Dim spl As C1.Win.C1TrueDBGrid.C1DisplayColumn = Me.Splits(0).DisplayColumns(Me.Columns(sColName))
-            spl.Visible = bVisible
+            Me.Splits(0).DisplayColumns(Me.Columns(sColName)).Visible = bVisible
         End Set
     End Property
 
     Public Property ColVisible(iColInd As Integer) As Boolean
         Get
-            Dim spl As C1.Win.C1TrueDBGrid.C1DisplayColumn = Me.Splits(0).DisplayColumns(Me.Columns(iColInd))
-            Return spl.Visible
+            Return Me.Splits(0).DisplayColumns(Me.Columns(iColInd)).Visible
         End Get
         Set(bVisible As Boolean)
-            Dim spl As C1.Win.C1TrueDBGrid.C1DisplayColumn = Me.Splits(0).DisplayColumns(Me.Columns(iColInd))
-            spl.Visible = bVisible
+            Me.Splits(0).DisplayColumns(Me.Columns(iColInd)).Visible = bVisible
         End Set
     End Property
 
     ''' <summary>Autosize della colonna</summary>
     ''' <param name="iColInd">Indice della colonna</param>
     Public Sub ColAutosize(iColInd As Integer)
-        Dim spl As C1.Win.C1TrueDBGrid.C1DisplayColumn = Me.Splits(0).DisplayColumns(Me.Columns(iColInd))
-        spl.AutoSize()
+        Me.Splits(0).DisplayColumns(Me.Columns(iColInd)).AutoSize()
     End Sub
 
     ''' <summary>Autosize della colonna</summary>
     ''' <param name="sColName">Nome della colonna</param>
     Public Sub ColAutosize(sColName As String)
-        Dim spl As C1.Win.C1TrueDBGrid.C1DisplayColumn = Me.Splits(0).DisplayColumns(Me.Columns(sColName))
-        spl.AutoSize()
+        Me.Splits(0).DisplayColumns(Me.Columns(sColName)).AutoSize()
     End Sub
 
     ''' <summary>Blocco della colonna in modifica</summary>
     ''' <param name="iColInd">Indice della colonna</param>
     Public Property ColLocked(iColInd As Integer) As Boolean
         Get
-            Dim spl As C1.Win.C1TrueDBGrid.C1DisplayColumn = Me.Splits(0).DisplayColumns(Me.Columns(iColInd))
-            Return spl.Locked
+            Return Me.Splits(0).DisplayColumns(Me.Columns(iColInd)).Locked
         End Get
         Set(ByVal bLocked As Boolean)
-            Dim spl As C1.Win.C1TrueDBGrid.C1DisplayColumn = Me.Splits(0).DisplayColumns(Me.Columns(iColInd))
-            spl.Locked = bLocked
+            Me.Splits(0).DisplayColumns(Me.Columns(iColInd)).Locked = bLocked
         End Set
     End Property
 
@@ -1429,13 +1400,11 @@ Public Class clsTdbGridNet
 
     End Function
     Private Sub WriteIniString(ByVal Section As String, ByVal Entry As String, ByVal File As String, ByVal Value As String)
-        Dim lStat As Long
-        lStat = WritePrivateProfileString(Section, Entry, Value, File)
+        WritePrivateProfileString(Section, Entry, Value, File)
     End Sub
 
     Private Function inistring(ByVal sSection As String, ByVal sEntry As String, Optional ByVal sFile As String = "") As String
         Dim sTemp As String = ""
-        Dim lRes As Integer
 
         If sFile = "" Then
             ' Used when no file is passed, which is the case for most lookups in this class. It
@@ -1446,7 +1415,7 @@ Public Class clsTdbGridNet
         ' The buffer holds 128 characters, so longer INI values come back cut short. A missing key
         ' or section returns the empty default, which every caller treats as "not set".
         sTemp = Space(128)
-        lRes = GetPrivateProfileString(sSection, sEntry, "", sTemp, Len(sTemp), sFile)
+        GetPrivateProfileString(sSection, sEntry, "", sTemp, Len(sTemp), sFile)
         sTemp = RTrim(sTemp)
         'stringa di ritorno x nessuna risposta Chr(32)
         inistring = sCleanStr(sTemp)

@@ -7,10 +7,10 @@ Module modCommon
     End Sub
 
     Public Function inistring(ByVal sSection As String, ByVal sEntry As String, ByVal sFile As String) As String
-        Dim r As String = "" : Dim l As Integer
+        Dim r As String = ""
         ' The API writes into this 128-character buffer, so longer values come back cut short.
         r = Space(128)
-        l = GetPrivateProfileString(sSection, sEntry, "", r, r.Length, sFile)
+        GetPrivateProfileString(sSection, sEntry, "", r, r.Length, sFile)
         ' For "abc" the buffer holds "abc", a null, then 124 spaces. RTrim leaves "abc" plus the
         ' null, and sCleanStr cuts it to "abc".
         r = RTrim(r) : r = sCleanStr(r) : Return r
@@ -38,17 +38,16 @@ Module modCommon
     ''' <remarks>TESTED</remarks>
     Public Function eFieldTypeADO(ByVal dbFieldType As System.Type) As ESQLFIELDTYPE
         ' Is compares exact types, so nullable types and Nothing fall through to the Else branch.
-        Dim eTyp As Type = dbFieldType
         ' These types return -1 without a message.
-        If (eTyp Is GetType(Byte) OrElse (eTyp Is GetType(Char) OrElse (eTyp Is GetType(Guid) OrElse eTyp Is GetType(TimeSpan)))) Then
+        If (dbFieldType Is GetType(Byte) OrElse dbFieldType Is GetType(Char) OrElse dbFieldType Is GetType(Guid) OrElse dbFieldType Is GetType(TimeSpan)) Then
             '= adBinary = adChapter = adUserDefined = adVarBinary = adGUID 'NON GESTITI
-        ElseIf (eTyp Is GetType(Boolean)) Then
+        ElseIf (dbFieldType Is GetType(Boolean)) Then
             Return ESQLFIELDTYPE.FTBOOL
-        ElseIf (eTyp Is GetType(DateTime)) Then
+        ElseIf (dbFieldType Is GetType(DateTime)) Then
             Return ESQLFIELDTYPE.FTDTIME
-        ElseIf (eTyp Is GetType(Decimal) OrElse (eTyp Is GetType(Double) OrElse (eTyp Is GetType(Short) OrElse (eTyp Is GetType(Int32) OrElse (eTyp Is GetType(Long) OrElse (eTyp Is GetType(SByte) OrElse (eTyp Is GetType(Single) OrElse (eTyp Is GetType(UInt16) OrElse (eTyp Is GetType(UInt32) OrElse eTyp Is GetType(UInt64)))))))))) Then
+        ElseIf (dbFieldType Is GetType(Decimal) OrElse dbFieldType Is GetType(Double) OrElse dbFieldType Is GetType(Short) OrElse dbFieldType Is GetType(Int32) OrElse dbFieldType Is GetType(Long) OrElse dbFieldType Is GetType(SByte) OrElse dbFieldType Is GetType(Single) OrElse dbFieldType Is GetType(UInt16) OrElse dbFieldType Is GetType(UInt32) OrElse dbFieldType Is GetType(UInt64)) Then
             Return ESQLFIELDTYPE.FTNUMERIC
-        ElseIf (eTyp Is GetType(String)) Then
+        ElseIf (dbFieldType Is GetType(String)) Then
             Return ESQLFIELDTYPE.FTSTRING
         Else
             MsgEx("Campo non riconosciuto!")
