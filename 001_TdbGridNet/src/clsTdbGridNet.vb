@@ -970,16 +970,16 @@ Public Class clsTdbGridNet
     Public ReadOnly Property GetDispColFromDataColum(iColInd As Integer) As C1.Win.C1TrueDBGrid.C1DisplayColumn
         Get
             Dim oDataColumn As C1.Win.C1TrueDBGrid.C1DataColumn = Me.Columns(iColInd)
-            Dim DispColUnr As C1.Win.C1TrueDBGrid.C1DisplayColumn
+            Dim DispColFound As C1.Win.C1TrueDBGrid.C1DisplayColumn
             For i As Integer = 0 To Me.Splits.Count - 1
                 ' Looks through the splits in order and returns the display column from the first
                 ' split bound to this data column.
-                DispColUnr = (From x In Me.Splits(i).DisplayColumns Select DispCol = CType(x, C1.Win.C1TrueDBGrid.C1DisplayColumn) Where DispCol.DataColumn.Equals(oDataColumn)).First
-                If DispColUnr IsNot Nothing Then
+                DispColFound = (From x In Me.Splits(i).DisplayColumns Select DispCol = CType(x, C1.Win.C1TrueDBGrid.C1DisplayColumn) Where DispCol.DataColumn.Equals(oDataColumn)).First
+                If DispColFound IsNot Nothing Then
                     Exit For
                 End If
             Next i
-            Return DispColUnr
+            Return DispColFound
 
 
         End Get
@@ -1078,7 +1078,7 @@ Public Class clsTdbGridNet
 
 #Region "caricamento e salvataggio impostazioni grafiche griglia da ini"
     Private Sub INISetColumnsGrid(ByVal bColAutosize As Boolean)
-        Dim iIniColPos As Integer = -1
+        Dim iCurrentColPos As Integer = -1
         Dim iColumnPosition As Integer = -1
         Dim iSizeCol As Integer = -1
         Dim fntGrid As Font = INIGetGridFont()
@@ -1095,11 +1095,11 @@ Public Class clsTdbGridNet
         ' DisplayColumns while enumerating it directly would break the enumeration.
         For Each obDisplayColumn In oLst.OrderBy(Function(dc) INIGetColOrder(dc.DataColumn.DataField.ToUpper))
             ' sa le impostazioni grafiche salvate per questa colonna
-            iIniColPos = ColIndex(obDisplayColumn)
+            iCurrentColPos = ColIndex(obDisplayColumn)
             ' The column is taken out first, so the saved order is applied one column at a time.
             ' The columns go in order of their saved position, so each insert leaves the ones
             ' placed before it where they are.
-            Me.Splits(0).DisplayColumns.RemoveAt(iIniColPos)
+            Me.Splits(0).DisplayColumns.RemoveAt(iCurrentColPos)
             ' sposto la colonna nel posto assegnato
             iColumnPosition = INIGetColOrder(obDisplayColumn.DataColumn.DataField.ToUpper)
             If iColumnPosition <> -1 Then
@@ -1108,7 +1108,7 @@ Public Class clsTdbGridNet
             Else
                 ' With no saved order, the column goes back to the position it had just before
                 ' removal.
-                Me.Splits(0).DisplayColumns.Insert(iIniColPos, obDisplayColumn)
+                Me.Splits(0).DisplayColumns.Insert(iCurrentColPos, obDisplayColumn)
             End If
             ' assegno la visibilità
             obDisplayColumn.Visible = INIGetColVisible(obDisplayColumn.DataColumn.DataField.ToUpper)
@@ -1226,8 +1226,8 @@ Public Class clsTdbGridNet
         Dim sResult As String
         Dim sNomeFont As String
         Dim iSize As Single = 10
-        Dim b1Bold As Boolean
-        Dim b1Italic As Boolean
+        Dim bBold As Boolean
+        Dim bItalic As Boolean
 
         sNomeFont = inistring(sSezione, "FontName")
         ' With no saved font name, the grid uses the parent form's font family, at size 10 unless
@@ -1245,27 +1245,27 @@ Public Class clsTdbGridNet
         sResult = inistring(sSezione, "FontBold")
         If Not sResult Is Nothing And sResult <> "" Then
             If CInt(sResult) = 0 Then
-                b1Bold = False
+                bBold = False
             Else
-                b1Bold = True
+                bBold = True
             End If
         End If
 
         sResult = inistring(sSezione, "FontItalic")
         If Not sResult Is Nothing And sResult <> "" Then
             If CInt(sResult) = 0 Then
-                b1Italic = False
+                bItalic = False
             Else
-                b1Italic = True
+                bItalic = True
             End If
         End If
 
         ' restituisco il font
-        If b1Bold = True And b1Italic = False Then
+        If bBold = True And bItalic = False Then
             Return New Font(sNomeFont, iSize, FontStyle.Bold)
-        ElseIf b1Bold = False And b1Italic = True Then
+        ElseIf bBold = False And bItalic = True Then
             Return New Font(sNomeFont, iSize, FontStyle.Italic)
-        ElseIf b1Bold = True And b1Italic = True Then
+        ElseIf bBold = True And bItalic = True Then
             Return New Font(sNomeFont, iSize, FontStyle.Bold Or FontStyle.Italic)
         Else
             Return New Font(sNomeFont, iSize)
@@ -1293,13 +1293,13 @@ Public Class clsTdbGridNet
     End Function
 
     ' create section of grid in ini file, and write grids image params in adequate section
-    Private Function INICreate(ByRef p_sIniGriglie As String)
-        WriteIniString("ImpostazioniGraficaGriglia", "SfondoPrimaRiga", p_sIniGriglie, "16770764")
-        WriteIniString("ImpostazioniGraficaGriglia", "SfondoSecondaRiga", p_sIniGriglie, "16777215")
-        WriteIniString("ImpostazioniGraficaGriglia", "Testo", p_sIniGriglie, "0")
-        WriteIniString("ImpostazioniGraficaGriglia", "ColoreGriglia", p_sIniGriglie, "8421376")
-        WriteIniString("ImpostazioniGraficaGriglia", "IntestazioneGriglia", p_sIniGriglie, "16711680")
-        WriteIniString("ImpostazioniGraficaGriglia", "IntestazioneTesto", p_sIniGriglie, "16777215")
+    Private Function INICreate(ByRef sFile As String)
+        WriteIniString("ImpostazioniGraficaGriglia", "SfondoPrimaRiga", sFile, "16770764")
+        WriteIniString("ImpostazioniGraficaGriglia", "SfondoSecondaRiga", sFile, "16777215")
+        WriteIniString("ImpostazioniGraficaGriglia", "Testo", sFile, "0")
+        WriteIniString("ImpostazioniGraficaGriglia", "ColoreGriglia", sFile, "8421376")
+        WriteIniString("ImpostazioniGraficaGriglia", "IntestazioneGriglia", sFile, "16711680")
+        WriteIniString("ImpostazioniGraficaGriglia", "IntestazioneTesto", sFile, "16777215")
     End Function
 
     Private Sub INIImpostaStampante()

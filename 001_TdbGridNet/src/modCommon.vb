@@ -35,7 +35,6 @@ Module modCommon
     ''' <para>Restituisce il tipo di dato dei campi</para>
     ''' <para>Valori possibili: -1 per "Non riconosciuto", 0 per "Stringa", 1 per "Numerico", 2 per "Booleano" e 3 per "Data"</para>
     ''' </summary>
-    ''' <remarks>TESTED</remarks>
     Public Function eFieldTypeADO(ByVal dbFieldType As System.Type) As ESQLFIELDTYPE
         ' Is compares exact types, so nullable types and Nothing fall through to the Else branch.
         ' These types return -1 without a message.
