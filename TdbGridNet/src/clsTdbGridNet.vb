@@ -1085,7 +1085,7 @@ Public Class clsTdbGridNet
         Dim obDisplayColumn As C1.Win.C1TrueDBGrid.C1DisplayColumn
         ' The section name is "EXE.FormName.Tag". Two grids on the same form need different Tag
         ' values, or they share one section.
-        p_sSezioneGrigliaIni = CodeArchitects.VB6Library.VB6Methods.App6.EXEName & "." & Me.Parent.Name & "." & CStr(Me.Tag)
+        p_sSezioneGrigliaIni = CodeArchitects.VB6Library.VB6Methods.App6.EXEName & "." & Me.Parent.Name & "." & Me.Tag
         Dim oLst As New List(Of C1.Win.C1TrueDBGrid.C1DisplayColumn)
         For Each obDisplayColumn In Me.Splits(0).DisplayColumns
             oLst.Add(obDisplayColumn)
