@@ -25,7 +25,7 @@ InizioPagina:
         ' m_StrFormat is a shared field, so alignment and trimming are set again on each page.
         ' When p_bAltezzaRigheAuto is set the flags are left as they are. Otherwise text is kept
         ' on one line and is not clipped to its cell.
-        If Not CType(m_tdbGrid, clsGrid).p_bAltezzaRigheAuto Then m_StrFormat.FormatFlags = Drawing.StringFormatFlags.NoClip Or Drawing.StringFormatFlags.NoWrap
+        If Not m_tdbGrid.p_bAltezzaRigheAuto Then m_StrFormat.FormatFlags = Drawing.StringFormatFlags.NoClip Or Drawing.StringFormatFlags.NoWrap
         'Imposta bordo margini
         If (PrinterSettings.PrintRange = PrintRange.SomePages) Then
             ' Every drawing call and transform is wrapped in this same test, m_iFromPage <=
@@ -66,7 +66,7 @@ InizioPagina:
         If m_bDebug Then MessageBox.Show("STAMPO TABELLA")
         'Stampo griglia della prima parte
         'Stampo tabella
-        If CType(m_tdbGrid, clsGrid).p_bStampaColonnePiuRighe Then
+        If m_tdbGrid.p_bStampaColonnePiuRighe Then
             m_iWSumCol = 0
             Dim sumGridHeaderCol As Integer = 0
             m_StrFormat.LineAlignment = StringAlignment.Center
@@ -88,25 +88,25 @@ InizioPagina:
                 If (PrinterSettings.PrintRange = PrintRange.SomePages) Then
                     If (m_iFromPage <= m_iTotalPages And m_iToPage >= m_iTotalPages) Then
                         'Print the header cell
-                        If (Not CType(m_tdbGrid, clsGrid).p_bSfondoBianco) Then
-                            e.Graphics.FillRectangle(New SolidBrush(CType(m_tdbGrid, clsGrid).p_GridHeaderTextBackColor), m_Rect)
-                            e.Graphics.DrawString(CType(m_tdbGrid, clsGrid).Columns(n).Caption, CType(m_tdbGrid, clsGrid).Font, _
-                                                  New SolidBrush(CType(m_tdbGrid, clsGrid).p_GridHeaderTextColor), m_Rect, m_StrFormat)
+                        If (Not m_tdbGrid.p_bSfondoBianco) Then
+                            e.Graphics.FillRectangle(New SolidBrush(m_tdbGrid.p_GridHeaderTextBackColor), m_Rect)
+                            e.Graphics.DrawString(m_tdbGrid.Columns(n).Caption, m_tdbGrid.Font, _
+                                                  New SolidBrush(m_tdbGrid.p_GridHeaderTextColor), m_Rect, m_StrFormat)
                         Else
                             e.Graphics.FillRectangle(Brushes.LightGray, m_Rect)
-                            e.Graphics.DrawString(CType(m_tdbGrid, clsGrid).Columns(n).Caption, CType(m_tdbGrid, clsGrid).Font, Brushes.Black, m_Rect, m_StrFormat)
+                            e.Graphics.DrawString(m_tdbGrid.Columns(n).Caption, m_tdbGrid.Font, Brushes.Black, m_Rect, m_StrFormat)
                         End If
                         'Print the cell border
                         ControlPaint.DrawBorder(e.Graphics, m_Rect, Color.LightGray, ButtonBorderStyle.Outset)
                     End If
                 Else
-                    If (Not CType(m_tdbGrid, clsGrid).p_bSfondoBianco) Then
-                        e.Graphics.FillRectangle(New SolidBrush(CType(m_tdbGrid, clsGrid).p_GridHeaderTextBackColor), m_Rect)
-                        e.Graphics.DrawString(CType(m_tdbGrid, clsGrid).Columns(n).Caption, CType(m_tdbGrid, clsGrid).Font, _
-                                              New SolidBrush(CType(m_tdbGrid, clsGrid).p_GridHeaderTextColor), m_Rect, m_StrFormat)
+                    If (Not m_tdbGrid.p_bSfondoBianco) Then
+                        e.Graphics.FillRectangle(New SolidBrush(m_tdbGrid.p_GridHeaderTextBackColor), m_Rect)
+                        e.Graphics.DrawString(m_tdbGrid.Columns(n).Caption, m_tdbGrid.Font, _
+                                              New SolidBrush(m_tdbGrid.p_GridHeaderTextColor), m_Rect, m_StrFormat)
                     Else
                         e.Graphics.FillRectangle(Brushes.LightGray, m_Rect)
-                        e.Graphics.DrawString(CType(m_tdbGrid, clsGrid).Columns(n).Caption, CType(m_tdbGrid, clsGrid).Font, Brushes.Black, m_Rect, m_StrFormat)
+                        e.Graphics.DrawString(m_tdbGrid.Columns(n).Caption, m_tdbGrid.Font, Brushes.Black, m_Rect, m_StrFormat)
                     End If
                     'Print the cell border
                     ControlPaint.DrawBorder(e.Graphics, m_Rect, Color.LightGray, ButtonBorderStyle.Outset)
@@ -174,13 +174,13 @@ InizioPagina:
                         If (m_iFromPage <= m_iTotalPages And m_iToPage >= m_iTotalPages) Then
                             ' With p_bSfondoBianco set, cells get no fill and text is black; only
                             ' the grid lines keep m_clrColLIne.
-                            If (Not CType(m_tdbGrid, clsGrid).p_bSfondoBianco) Then
+                            If (Not m_tdbGrid.p_bSfondoBianco) Then
                                 ' Banding follows the grid row index, not the position on the
                                 ' page, so the alternation continues unbroken across page breaks.
                                 If r Mod 2 = 0 Then
-                                    e.Graphics.FillRectangle(New SolidBrush(CType(m_tdbGrid, clsGrid).p_EvenRowColor), m_Rect)
+                                    e.Graphics.FillRectangle(New SolidBrush(m_tdbGrid.p_EvenRowColor), m_Rect)
                                 Else
-                                    e.Graphics.FillRectangle(New SolidBrush(CType(m_tdbGrid, clsGrid).p_OddRowColor), m_Rect)
+                                    e.Graphics.FillRectangle(New SolidBrush(m_tdbGrid.p_OddRowColor), m_Rect)
                                 End If
                                 If m_iPageCol > 1 Then
                                     ' sumGridRowCol is the line of the wrapped record being drawn.
@@ -212,17 +212,17 @@ InizioPagina:
                                         If m_cellStyle(0).Font IsNot Nothing Then
                                             e.Graphics.DrawString(formtext, m_cellStyle(0).Font, New SolidBrush(m_cellStyle(0).ForeColor), m_Rect, m_StrFormat)
                                         Else
-                                            e.Graphics.DrawString(formtext, CType(m_tdbGrid, clsGrid).Font, New SolidBrush(m_cellStyle(0).ForeColor), m_Rect, m_StrFormat)
+                                            e.Graphics.DrawString(formtext, m_tdbGrid.Font, New SolidBrush(m_cellStyle(0).ForeColor), m_Rect, m_StrFormat)
                                         End If
                                     Else
                                         If m_cellStyle(0).Font IsNot Nothing Then
                                             e.Graphics.DrawString(formtext, m_cellStyle(0).Font, New SolidBrush(m_clrColText), m_Rect, m_StrFormat)
                                         Else
-                                            e.Graphics.DrawString(formtext, CType(m_tdbGrid, clsGrid).Font, New SolidBrush(m_clrColText), m_Rect, m_StrFormat)
+                                            e.Graphics.DrawString(formtext, m_tdbGrid.Font, New SolidBrush(m_clrColText), m_Rect, m_StrFormat)
                                         End If
                                     End If
                                 Else
-                                    e.Graphics.DrawString(formtext, CType(m_tdbGrid, clsGrid).Font, New SolidBrush(m_clrColText), m_Rect, m_StrFormat)
+                                    e.Graphics.DrawString(formtext, m_tdbGrid.Font, New SolidBrush(m_clrColText), m_Rect, m_StrFormat)
 
                                 End If
                             Else
@@ -231,20 +231,20 @@ InizioPagina:
                                     If m_cellStyle(0).Font IsNot Nothing Then
                                         e.Graphics.DrawString(formtext, m_cellStyle(0).Font, Brushes.Black, m_Rect, m_StrFormat)
                                     Else
-                                        e.Graphics.DrawString(formtext, CType(m_tdbGrid, clsGrid).Font, Brushes.Black, m_Rect, m_StrFormat)
+                                        e.Graphics.DrawString(formtext, m_tdbGrid.Font, Brushes.Black, m_Rect, m_StrFormat)
                                     End If
                                 Else
-                                    e.Graphics.DrawString(formtext, CType(m_tdbGrid, clsGrid).Font, Brushes.Black, m_Rect, m_StrFormat)
+                                    e.Graphics.DrawString(formtext, m_tdbGrid.Font, Brushes.Black, m_Rect, m_StrFormat)
                                 End If
 
                             End If
                         End If
                     Else
-                        If (Not CType(m_tdbGrid, clsGrid).p_bSfondoBianco) Then
+                        If (Not m_tdbGrid.p_bSfondoBianco) Then
                             If r Mod 2 = 0 Then
-                                e.Graphics.FillRectangle(New SolidBrush(CType(m_tdbGrid, clsGrid).p_EvenRowColor), m_Rect)
+                                e.Graphics.FillRectangle(New SolidBrush(m_tdbGrid.p_EvenRowColor), m_Rect)
                             Else
-                                e.Graphics.FillRectangle(New SolidBrush(CType(m_tdbGrid, clsGrid).p_OddRowColor), m_Rect)
+                                e.Graphics.FillRectangle(New SolidBrush(m_tdbGrid.p_OddRowColor), m_Rect)
                             End If
 
                             If m_iPageCol > 1 Then
@@ -270,17 +270,17 @@ InizioPagina:
                                     If m_cellStyle(0).Font IsNot Nothing Then
                                         e.Graphics.DrawString(formtext, m_cellStyle(0).Font, New SolidBrush(m_cellStyle(0).ForeColor), m_Rect, m_StrFormat)
                                     Else
-                                        e.Graphics.DrawString(formtext, CType(m_tdbGrid, clsGrid).Font, New SolidBrush(m_cellStyle(0).ForeColor), m_Rect, m_StrFormat)
+                                        e.Graphics.DrawString(formtext, m_tdbGrid.Font, New SolidBrush(m_cellStyle(0).ForeColor), m_Rect, m_StrFormat)
                                     End If
                                 Else
                                     If m_cellStyle(0).Font IsNot Nothing Then
                                         e.Graphics.DrawString(formtext, m_cellStyle(0).Font, New SolidBrush(m_clrColText), m_Rect, m_StrFormat)
                                     Else
-                                        e.Graphics.DrawString(formtext, CType(m_tdbGrid, clsGrid).Font, New SolidBrush(m_clrColText), m_Rect, m_StrFormat)
+                                        e.Graphics.DrawString(formtext, m_tdbGrid.Font, New SolidBrush(m_clrColText), m_Rect, m_StrFormat)
                                     End If
                                 End If
                             Else
-                                e.Graphics.DrawString(formtext, CType(m_tdbGrid, clsGrid).Font, New SolidBrush(m_clrColText), m_Rect, m_StrFormat)
+                                e.Graphics.DrawString(formtext, m_tdbGrid.Font, New SolidBrush(m_clrColText), m_Rect, m_StrFormat)
                             End If
                         Else
 
@@ -289,10 +289,10 @@ InizioPagina:
                                 If m_cellStyle(0).Font IsNot Nothing Then
                                     e.Graphics.DrawString(formtext, m_cellStyle(0).Font, Brushes.Black, m_Rect, m_StrFormat)
                                 Else
-                                    e.Graphics.DrawString(formtext, CType(m_tdbGrid, clsGrid).Font, Brushes.Black, m_Rect, m_StrFormat)
+                                    e.Graphics.DrawString(formtext, m_tdbGrid.Font, Brushes.Black, m_Rect, m_StrFormat)
                                 End If
                             Else
-                                e.Graphics.DrawString(formtext, CType(m_tdbGrid, clsGrid).Font, Brushes.Black, m_Rect, m_StrFormat)
+                                e.Graphics.DrawString(formtext, m_tdbGrid.Font, Brushes.Black, m_Rect, m_StrFormat)
                             End If
 
                         End If
@@ -339,7 +339,7 @@ InizioPagina:
                             Else
                                 e.Graphics.DrawRectangle(New Pen(m_clrColLIne), m_Rect)
                             End If
-                            e.Graphics.DrawString(formtext, CType(m_tdbGrid, clsGrid).Font, Brushes.Black, m_Rect, m_StrFormat)
+                            e.Graphics.DrawString(formtext, m_tdbGrid.Font, Brushes.Black, m_Rect, m_StrFormat)
                         End If
                     Else
                         m_Rect = New Rectangle(m_iWSumCol - m_tdbGrid.ColWidth(c) - 5, sumGridHeaderCol, m_tdbGrid.ColWidth(c) + 5, m_iHGridColHeader)
@@ -359,7 +359,7 @@ InizioPagina:
                         Else
                             e.Graphics.DrawRectangle(New Pen(m_clrColLIne), m_Rect)
                         End If
-                        e.Graphics.DrawString(formtext, CType(m_tdbGrid, clsGrid).Font, Brushes.Black, m_Rect, m_StrFormat)
+                        e.Graphics.DrawString(formtext, m_tdbGrid.Font, Brushes.Black, m_Rect, m_StrFormat)
                     End If
                 Next
                 sumGridHeaderCol += m_iHGridColHeader
@@ -375,7 +375,7 @@ InizioPagina:
             ' Group captions are printed only when there is more than one split. m_iCurrSplit and
             ' m_iSumColCurrSplit keep their values between pages, so a group cut by a page edge
             ' carries on at the left of the next page.
-            If CType(m_tdbGrid, clsGrid).Splits.Count > 1 Then
+            If m_tdbGrid.Splits.Count > 1 Then
                 'Stampo la Cella dello Split
                 For c As Integer = m_OldColIndex To m_tdbGrid.Columns.Count - 1
                     If m_bDebug Then MessageBox.Show("COL" & c & " SPLIT " & m_iCurrSplit)
@@ -397,12 +397,12 @@ InizioPagina:
                             If (PrinterSettings.PrintRange = PrintRange.SomePages) Then
                                 If (m_iFromPage <= m_iTotalPages And m_iToPage >= m_iTotalPages) Then
                                     e.Graphics.FillRectangle(Brushes.LightGray, m_Rect)
-                                    e.Graphics.DrawString(CType(m_tdbGrid, clsGrid).Splits(m_iCurrSplit).Caption, CType(m_tdbGrid, clsGrid).Font, Brushes.Black, m_Rect, m_StrFormat)
+                                    e.Graphics.DrawString(m_tdbGrid.Splits(m_iCurrSplit).Caption, m_tdbGrid.Font, Brushes.Black, m_Rect, m_StrFormat)
                                     ControlPaint.DrawBorder(e.Graphics, m_Rect, Color.LightGray, ButtonBorderStyle.Outset)
                                 End If
                             Else
                                 e.Graphics.FillRectangle(Brushes.LightGray, m_Rect)
-                                e.Graphics.DrawString(CType(m_tdbGrid, clsGrid).Splits(m_iCurrSplit).Caption, CType(m_tdbGrid, clsGrid).Font, Brushes.Black, m_Rect, m_StrFormat)
+                                e.Graphics.DrawString(m_tdbGrid.Splits(m_iCurrSplit).Caption, m_tdbGrid.Font, Brushes.Black, m_Rect, m_StrFormat)
                                 ControlPaint.DrawBorder(e.Graphics, m_Rect, Color.LightGray, ButtonBorderStyle.Outset)
                             End If
 
@@ -410,24 +410,24 @@ InizioPagina:
                         Exit For
                     End If
                     'Colonna successiva appartiene ad un'altro Padre, stampo la cella del padre precedente
-                    If c = m_iSumColCurrSplit + CType(m_tdbGrid, clsGrid).Splits(m_iCurrSplit).SplitSize - 1 Then
+                    If c = m_iSumColCurrSplit + m_tdbGrid.Splits(m_iCurrSplit).SplitSize - 1 Then
                         m_Rect = New Rectangle(m_iLastSplitX, 0, (m_iWSumCol - m_iLastSplitX), m_iHGridColHeader)
                         If (PrinterSettings.PrintRange = PrintRange.SomePages) Then
                             If (m_iFromPage <= m_iTotalPages And m_iToPage >= m_iTotalPages) Then
                                 e.Graphics.FillRectangle(Brushes.LightGray, m_Rect)
-                                e.Graphics.DrawString(CType(m_tdbGrid, clsGrid).Splits(m_iCurrSplit).Caption, CType(m_tdbGrid, clsGrid).Font, Brushes.Black, m_Rect, m_StrFormat)
+                                e.Graphics.DrawString(m_tdbGrid.Splits(m_iCurrSplit).Caption, m_tdbGrid.Font, Brushes.Black, m_Rect, m_StrFormat)
                                 ControlPaint.DrawBorder(e.Graphics, m_Rect, Color.LightGray, ButtonBorderStyle.Outset)
                             End If
                         Else
                             e.Graphics.FillRectangle(Brushes.LightGray, m_Rect)
-                            e.Graphics.DrawString(CType(m_tdbGrid, clsGrid).Splits(m_iCurrSplit).Caption, CType(m_tdbGrid, clsGrid).Font, Brushes.Black, m_Rect, m_StrFormat)
+                            e.Graphics.DrawString(m_tdbGrid.Splits(m_iCurrSplit).Caption, m_tdbGrid.Font, Brushes.Black, m_Rect, m_StrFormat)
                             ControlPaint.DrawBorder(e.Graphics, m_Rect, Color.LightGray, ButtonBorderStyle.Outset)
 
                         End If
                         'This is the space between the two Groups that will not be used
                         m_iWSumCol += 8
                         m_iLastSplitX = m_iWSumCol
-                        m_iSumColCurrSplit += CType(m_tdbGrid, clsGrid).Splits(m_iCurrSplit).SplitSize
+                        m_iSumColCurrSplit += m_tdbGrid.Splits(m_iCurrSplit).SplitSize
                         m_iCurrSplit += 1
                     End If
                 Next
@@ -473,25 +473,25 @@ InizioPagina:
                 m_Rect = New Rectangle(m_iWSumCol - m_tdbGrid.ColWidth(c) - 6, sumGridHeaderCol, m_tdbGrid.ColWidth(c) + 7, m_iHGridColHeader)
                 If (PrinterSettings.PrintRange = PrintRange.SomePages) Then
                     If (m_iFromPage <= m_iTotalPages And m_iToPage >= m_iTotalPages) Then
-                        If (Not CType(m_tdbGrid, clsGrid).p_bSfondoBianco) Then
-                            e.Graphics.FillRectangle(New SolidBrush(CType(m_tdbGrid, clsGrid).p_GridHeaderTextBackColor), m_Rect)
-                            e.Graphics.DrawString(CType(m_tdbGrid, clsGrid).Columns(c).Caption, CType(m_tdbGrid, clsGrid).Font, _
-                                                  New SolidBrush(CType(m_tdbGrid, clsGrid).p_GridHeaderTextColor), m_Rect, m_StrFormat)
+                        If (Not m_tdbGrid.p_bSfondoBianco) Then
+                            e.Graphics.FillRectangle(New SolidBrush(m_tdbGrid.p_GridHeaderTextBackColor), m_Rect)
+                            e.Graphics.DrawString(m_tdbGrid.Columns(c).Caption, m_tdbGrid.Font, _
+                                                  New SolidBrush(m_tdbGrid.p_GridHeaderTextColor), m_Rect, m_StrFormat)
                         Else
                             e.Graphics.FillRectangle(Brushes.LightGray, m_Rect)
-                            e.Graphics.DrawString(CType(m_tdbGrid, clsGrid).Columns(c).Caption, CType(m_tdbGrid, clsGrid).Font, Brushes.Black, m_Rect, m_StrFormat)
+                            e.Graphics.DrawString(m_tdbGrid.Columns(c).Caption, m_tdbGrid.Font, Brushes.Black, m_Rect, m_StrFormat)
                         End If
 
                         ControlPaint.DrawBorder(e.Graphics, m_Rect, Color.LightGray, ButtonBorderStyle.Outset)
                     End If
                 Else
-                    If (Not CType(m_tdbGrid, clsGrid).p_bSfondoBianco) Then
-                        e.Graphics.FillRectangle(New SolidBrush(CType(m_tdbGrid, clsGrid).p_GridHeaderTextBackColor), m_Rect)
-                        e.Graphics.DrawString(CType(m_tdbGrid, clsGrid).Columns(c).Caption, CType(m_tdbGrid, clsGrid).Font, _
-                                              New SolidBrush(CType(m_tdbGrid, clsGrid).p_GridHeaderTextColor), m_Rect, m_StrFormat)
+                    If (Not m_tdbGrid.p_bSfondoBianco) Then
+                        e.Graphics.FillRectangle(New SolidBrush(m_tdbGrid.p_GridHeaderTextBackColor), m_Rect)
+                        e.Graphics.DrawString(m_tdbGrid.Columns(c).Caption, m_tdbGrid.Font, _
+                                              New SolidBrush(m_tdbGrid.p_GridHeaderTextColor), m_Rect, m_StrFormat)
                     Else
                         e.Graphics.FillRectangle(Brushes.LightGray, m_Rect)
-                        e.Graphics.DrawString(CType(m_tdbGrid, clsGrid).Columns(c).Caption, CType(m_tdbGrid, clsGrid).Font, Brushes.Black, m_Rect, m_StrFormat)
+                        e.Graphics.DrawString(m_tdbGrid.Columns(c).Caption, m_tdbGrid.Font, Brushes.Black, m_Rect, m_StrFormat)
                     End If
 
                     ControlPaint.DrawBorder(e.Graphics, m_Rect, Color.LightGray, ButtonBorderStyle.Outset)
@@ -541,11 +541,11 @@ InizioPagina:
                     If (PrinterSettings.PrintRange = PrintRange.SomePages) Then
                         If (m_iFromPage <= m_iTotalPages And m_iToPage >= m_iTotalPages) Then
 
-                            If (Not CType(m_tdbGrid, clsGrid).p_bSfondoBianco) Then
+                            If (Not m_tdbGrid.p_bSfondoBianco) Then
                                 If r Mod 2 = 0 Then
-                                    e.Graphics.FillRectangle(New SolidBrush(CType(m_tdbGrid, clsGrid).p_EvenRowColor), m_Rect)
+                                    e.Graphics.FillRectangle(New SolidBrush(m_tdbGrid.p_EvenRowColor), m_Rect)
                                 Else
-                                    e.Graphics.FillRectangle(New SolidBrush(CType(m_tdbGrid, clsGrid).p_OddRowColor), m_Rect)
+                                    e.Graphics.FillRectangle(New SolidBrush(m_tdbGrid.p_OddRowColor), m_Rect)
                                 End If
                                 If m_cellStyle.Count > 0 Then
                                     If m_cellStyle(0).BackColor IsNot Nothing Then
@@ -562,13 +562,13 @@ InizioPagina:
 
                                             e.Graphics.DrawString(formtext, m_cellStyle(0).Font, New SolidBrush(m_cellStyle(0).ForeColor), m_Rect, m_StrFormat)
                                         Else
-                                            e.Graphics.DrawString(formtext, CType(m_tdbGrid, clsGrid).Font, New SolidBrush(m_cellStyle(0).ForeColor), m_Rect, m_StrFormat)
+                                            e.Graphics.DrawString(formtext, m_tdbGrid.Font, New SolidBrush(m_cellStyle(0).ForeColor), m_Rect, m_StrFormat)
                                         End If
                                     Else
-                                        e.Graphics.DrawString(formtext, CType(m_tdbGrid, clsGrid).Font, New SolidBrush(m_clrColText), m_Rect, m_StrFormat)
+                                        e.Graphics.DrawString(formtext, m_tdbGrid.Font, New SolidBrush(m_clrColText), m_Rect, m_StrFormat)
                                     End If
                                 Else
-                                    e.Graphics.DrawString(formtext, CType(m_tdbGrid, clsGrid).Font, New SolidBrush(m_clrColText), m_Rect, m_StrFormat)
+                                    e.Graphics.DrawString(formtext, m_tdbGrid.Font, New SolidBrush(m_clrColText), m_Rect, m_StrFormat)
                                 End If
                             Else
                                 e.Graphics.DrawRectangle(New Pen(m_clrColLIne), m_Rect)
@@ -576,20 +576,20 @@ InizioPagina:
                                     If m_cellStyle(0).Font IsNot Nothing Then
                                         e.Graphics.DrawString(formtext, m_cellStyle(0).Font, Brushes.Black, m_Rect, m_StrFormat)
                                     Else
-                                        e.Graphics.DrawString(formtext, CType(m_tdbGrid, clsGrid).Font, Brushes.Black, m_Rect, m_StrFormat)
+                                        e.Graphics.DrawString(formtext, m_tdbGrid.Font, Brushes.Black, m_Rect, m_StrFormat)
                                     End If
                                 Else
-                                    e.Graphics.DrawString(formtext, CType(m_tdbGrid, clsGrid).Font, Brushes.Black, m_Rect, m_StrFormat)
+                                    e.Graphics.DrawString(formtext, m_tdbGrid.Font, Brushes.Black, m_Rect, m_StrFormat)
                                 End If
 
                             End If
                         End If
                     Else
-                        If (Not CType(m_tdbGrid, clsGrid).p_bSfondoBianco) Then
+                        If (Not m_tdbGrid.p_bSfondoBianco) Then
                             If r Mod 2 = 0 Then
-                                e.Graphics.FillRectangle(New SolidBrush(CType(m_tdbGrid, clsGrid).p_EvenRowColor), m_Rect)
+                                e.Graphics.FillRectangle(New SolidBrush(m_tdbGrid.p_EvenRowColor), m_Rect)
                             Else
-                                e.Graphics.FillRectangle(New SolidBrush(CType(m_tdbGrid, clsGrid).p_OddRowColor), m_Rect)
+                                e.Graphics.FillRectangle(New SolidBrush(m_tdbGrid.p_OddRowColor), m_Rect)
                             End If
                             If m_cellStyle.Count > 0 Then
                                 If m_cellStyle(0).BackColor IsNot Nothing Then
@@ -603,13 +603,13 @@ InizioPagina:
                                     If m_cellStyle(0).Font IsNot Nothing Then
                                         e.Graphics.DrawString(formtext, m_cellStyle(0).Font, New SolidBrush(m_cellStyle(0).ForeColor), m_Rect, m_StrFormat)
                                     Else
-                                        e.Graphics.DrawString(formtext, CType(m_tdbGrid, clsGrid).Font, New SolidBrush(m_cellStyle(0).ForeColor), m_Rect, m_StrFormat)
+                                        e.Graphics.DrawString(formtext, m_tdbGrid.Font, New SolidBrush(m_cellStyle(0).ForeColor), m_Rect, m_StrFormat)
                                     End If
                                 Else
-                                    e.Graphics.DrawString(formtext, CType(m_tdbGrid, clsGrid).Font, New SolidBrush(m_clrColText), m_Rect, m_StrFormat)
+                                    e.Graphics.DrawString(formtext, m_tdbGrid.Font, New SolidBrush(m_clrColText), m_Rect, m_StrFormat)
                                 End If
                             Else
-                                e.Graphics.DrawString(formtext, CType(m_tdbGrid, clsGrid).Font, New SolidBrush(m_clrColText), m_Rect, m_StrFormat)
+                                e.Graphics.DrawString(formtext, m_tdbGrid.Font, New SolidBrush(m_clrColText), m_Rect, m_StrFormat)
                             End If
 
                         Else
@@ -618,10 +618,10 @@ InizioPagina:
                                 If m_cellStyle(0).Font IsNot Nothing Then
                                     e.Graphics.DrawString(formtext, m_cellStyle(0).Font, Brushes.Black, m_Rect, m_StrFormat)
                                 Else
-                                    e.Graphics.DrawString(formtext, CType(m_tdbGrid, clsGrid).Font, Brushes.Black, m_Rect, m_StrFormat)
+                                    e.Graphics.DrawString(formtext, m_tdbGrid.Font, Brushes.Black, m_Rect, m_StrFormat)
                                 End If
                             Else
-                                e.Graphics.DrawString(formtext, CType(m_tdbGrid, clsGrid).Font, Brushes.Black, m_Rect, m_StrFormat)
+                                e.Graphics.DrawString(formtext, m_tdbGrid.Font, Brushes.Black, m_Rect, m_StrFormat)
                             End If
                         End If
                     End If
@@ -640,7 +640,7 @@ InizioPagina:
                             m_Rect = New Rectangle(m_iWSumCol - m_tdbGrid.ColWidth(c) - 5, sumGridHeaderCol, m_tdbGrid.ColWidth(c) + 5, m_iHGridColHeader)
                             e.Graphics.FillRectangle(Brushes.LightGray, m_Rect)
                             e.Graphics.DrawRectangle(New Pen(m_clrColLIne), m_Rect)
-                            e.Graphics.DrawString(formtext, CType(m_tdbGrid, clsGrid).Font, Brushes.Black, m_Rect, m_StrFormat)
+                            e.Graphics.DrawString(formtext, m_tdbGrid.Font, Brushes.Black, m_Rect, m_StrFormat)
                             m_StrFormat.FormatFlags = m_iFormatFlagsTmp
                         End If
                         ' The y position returns to the top for the next column.
@@ -657,7 +657,7 @@ InizioPagina:
                         m_Rect = New Rectangle(m_iWSumCol - m_tdbGrid.ColWidth(c) - 5, sumGridHeaderCol, m_tdbGrid.ColWidth(c) + 5, m_iHGridColHeader)
                         e.Graphics.FillRectangle(Brushes.LightGray, m_Rect)
                         e.Graphics.DrawRectangle(New Pen(m_clrColLIne), m_Rect)
-                        e.Graphics.DrawString(formtext, CType(m_tdbGrid, clsGrid).Font, Brushes.Black, m_Rect, m_StrFormat)
+                        e.Graphics.DrawString(formtext, m_tdbGrid.Font, Brushes.Black, m_Rect, m_StrFormat)
                         m_StrFormat.FormatFlags = m_iFormatFlagsTmp
                     End If
                     sumGridHeaderCol = 0
@@ -683,7 +683,7 @@ InizioPagina:
                 ' Page footer text starts below the column footer band: m_iPageCol lines of it in
                 ' wrap mode, one line otherwise, none without footers.
                 If (m_tdbGrid.ColumnFooters) Then
-                    If (CType(m_tdbGrid, clsGrid).p_bStampaColonnePiuRighe) Then
+                    If (m_tdbGrid.p_bStampaColonnePiuRighe) Then
                         yoff = CInt(m_iHGridColHeader * m_iPageCol)
                     Else
                         yoff = m_iHGridColHeader
@@ -703,7 +703,7 @@ InizioPagina:
             If m_bDebug Then MessageBox.Show("STAMPO FOOTER PAGINA")
             Dim yoff As Integer
             If (m_tdbGrid.ColumnFooters) Then
-                If (CType(m_tdbGrid, clsGrid).p_bStampaColonnePiuRighe) Then
+                If (m_tdbGrid.p_bStampaColonnePiuRighe) Then
                     yoff = CInt(m_iHGridColHeader * m_iPageCol)
                 Else
                     yoff = m_iHGridColHeader
@@ -720,7 +720,7 @@ InizioPagina:
         End If
         'ME4-131
 
-        If CType(m_tdbGrid, clsGrid).p_bStampaColonnePiuRighe Then
+        If m_tdbGrid.p_bStampaColonnePiuRighe Then
             ' Wrap mode only pages downwards, since every column fits across the page by wrapping.
             ' m_CurrPage counts the vertical pages here against m_iPageRow.
             If m_CurrPage < m_iPageRow - 1 Then
