@@ -61,15 +61,15 @@ Partial Public Class clsPrinter
                     'x	Hexadecimal
                     'dd/mm/yyyy	date
                     Case "currency"
-                        Dim m_Total As Decimal
+                        Dim cValore As Decimal
                         ' Falls back in two steps: first strip everything but letters, digits,
                         ' dots and commas (such as a currency symbol), then drop whichever of dot
                         ' or comma is not the current decimal separator, treating it as a
                         ' thousands mark.
-                        If Not Decimal.TryParse(CStr(obValue), m_Total) Then
+                        If Not Decimal.TryParse(CStr(obValue), cValore) Then
                             Dim rgxGetNumbReg As New System.Text.RegularExpressions.Regex("[^0-9a-zA-Z\.,]+")
                             obValue = rgxGetNumbReg.Replace(CStr(obValue), "")
-                            If Not Decimal.TryParse(CStr(obValue), m_Total) Then
+                            If Not Decimal.TryParse(CStr(obValue), cValore) Then
                                 If Globalization.CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator.Equals(",") Then
                                     obValue = CStr(obValue).Replace(".", "")
                                 Else
@@ -78,13 +78,13 @@ Partial Public Class clsPrinter
                             End If
                         End If
                         ' If the value still does not parse, the result stays empty.
-                        If Decimal.TryParse(CStr(obValue), m_Total) Then sReturn = Format(m_Total, "c")
+                        If Decimal.TryParse(CStr(obValue), cValore) Then sReturn = Format(cValore, "c")
                     Case "percent"
-                        Dim m_Total As Decimal
-                        If Not Decimal.TryParse(CStr(obValue), m_Total) Then
+                        Dim cValore As Decimal
+                        If Not Decimal.TryParse(CStr(obValue), cValore) Then
                             Dim rgxGetNumbReg As New System.Text.RegularExpressions.Regex("[^0-9a-zA-Z\.,]+")
                             obValue = rgxGetNumbReg.Replace(CStr(obValue), "")
-                            If Not Decimal.TryParse(CStr(obValue), m_Total) Then
+                            If Not Decimal.TryParse(CStr(obValue), cValore) Then
                                 If Globalization.CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator.Equals(",") Then
                                     obValue = CStr(obValue).Replace(".", "")
                                 Else
@@ -94,7 +94,7 @@ Partial Public Class clsPrinter
                         End If
                         ' The input is in whole percents: 15 becomes 0.15, which the "p" format
                         ' shows as 15 percent.
-                        If Decimal.TryParse(CStr(obValue), m_Total) Then sReturn = Format(m_Total / 100, "p")
+                        If Decimal.TryParse(CStr(obValue), cValore) Then sReturn = Format(cValore / 100, "p")
                     Case "dd/mm/yyyy"
                         Dim dtApp As Date
                         Date.TryParse(CStr(obValue), dtApp)
@@ -126,7 +126,7 @@ Partial Public Class clsPrinter
         Call ImpostaMarginiDefault()
 
         If m_bDebug Then MessageBox.Show("CARICADATI GRUPPI")
-        AddDbConn("H2000MDB", sDbPath)
+        AddDbConn(DBH2000, sDbPath)
         m_tbSchede = New DataTable : m_tbGruppi = New DataTable
         CaricaDatiStampaGruppi("", "", "", m_tbSchede, m_tbGruppi, m_dicDit, m_dicAge)
         ' An empty list means every loaded group is printed.
@@ -213,7 +213,7 @@ Partial Public Class clsPrinter
         m_arrColumns.Add("Tipologia", TextRenderer.MeasureText("3", New Font("Arial", 8)).Width * 10)
         m_arrColumns.Add("N. Pax", TextRenderer.MeasureText("3", New Font("Arial", 8)).Width * 5)
         m_arrColumns.Add("Tratt.", TextRenderer.MeasureText("3", New Font("Arial", 8)).Width * 10)
-        For i As Integer = 1 To 18
+        For i As Integer = 1 To MAXNUMPERIODI
             m_arrColumns.Add("Listino " & CStr(i), TextRenderer.MeasureText("3", New Font("Arial", 8)).Width * 11)
             m_arrColumns.Add("Retta " & CStr(i), TextRenderer.MeasureText("3", New Font("Arial", 8)).Width * 11)
         Next
@@ -275,8 +275,8 @@ Partial Public Class clsPrinter
         If Me.m_bDebug Then MessageBox.Show("FINE NUMERO PAGINE PER RIGHE")
 
         'Set print flag al false
-        m_OldIndex = 0
-        m_OldIndex2 = 0
+        m_iCurrGruppo = 0
+        m_iFirstSchedaRow = 0
         m_OldColIndex = 0
         m_cRettaTotGruppo = 0
         m_iCurrCol = 0

@@ -15,7 +15,7 @@ Partial Public Class clsPrinter
 
     ''' <summary>
     ''' Handles one PrintPage call, which prints one page. State carried in fields between
-    ''' calls: m_OldIndex is the group, m_OldIndex2 the first detail row still to print,
+    ''' calls: m_iCurrGruppo is the group, m_iFirstSchedaRow the first detail row still to print,
     ''' m_OldColIndex the first column still to print, m_bPrint whether the group heading is
     ''' due.
     ''' </summary>
@@ -38,7 +38,7 @@ Partial Public Class clsPrinter
             Dim sVal As String
             Dim cTot As Decimal
             Dim iRow As Integer
-            Dim sValPax As String
+            Dim sValCella As String
 
 
             'questo primo giro viene fatto solo per intercettare quando stampare l'intestazione 
@@ -46,13 +46,13 @@ Partial Public Class clsPrinter
             If m_bPrint = True Then
                 If m_bDebug Then Windows.Forms.MessageBox.Show("STAMPO HEADER")
                 Dim sIntestGruppo As String = ""
-                If m_tbGruppi(CInt(m_OldIndex))("TIPODA").Equals("D") Then
-                    If m_dicDit.ContainsKey(m_tbGruppi(CInt(m_OldIndex))("COD_DIT_AGE").ToString) Then
-                        sIntestGruppo = "Ditta: " & m_dicDit(m_tbGruppi(CInt(m_OldIndex))("COD_DIT_AGE").ToString)
+                If m_tbGruppi(m_iCurrGruppo)("TIPODA").Equals("D") Then
+                    If m_dicDit.ContainsKey(m_tbGruppi(m_iCurrGruppo)("COD_DIT_AGE").ToString) Then
+                        sIntestGruppo = "Ditta: " & m_dicDit(m_tbGruppi(m_iCurrGruppo)("COD_DIT_AGE").ToString)
                     End If
-                ElseIf m_tbGruppi(CInt(m_OldIndex))("TIPODA").Equals("A") Then
-                    If m_dicAge.ContainsKey(m_tbGruppi(CInt(m_OldIndex))("COD_DIT_AGE").ToString) Then
-                        sIntestGruppo = "Agenzia: " & m_dicAge(m_tbGruppi(CInt(m_OldIndex))("COD_DIT_AGE").ToString)
+                ElseIf m_tbGruppi(m_iCurrGruppo)("TIPODA").Equals("A") Then
+                    If m_dicAge.ContainsKey(m_tbGruppi(m_iCurrGruppo)("COD_DIT_AGE").ToString) Then
+                        sIntestGruppo = "Agenzia: " & m_dicAge(m_tbGruppi(m_iCurrGruppo)("COD_DIT_AGE").ToString)
                     End If
                 End If
                 ' Pages outside the From..To range are still laid out, so the group, row and
@@ -61,9 +61,9 @@ Partial Public Class clsPrinter
                 If (PrinterSettings.PrintRange <> PrintRange.SomePages) Or (m_iFromPage <= m_iTotalPages And m_iToPage >= m_iTotalPages) Then
                     'per ogni pagina e record ciclo e  stampo le intestaizone 
                     m_Rect = New Rectangle(0, iTop, Me.iGetPrinterWidth - 6, m_iHHeader - 10)
-                    sVal = "Gruppo:" & m_tbGruppi(CInt(m_OldIndex))("GRUPPO_APPART") & Environment.NewLine
-                    sVal &= "Arrivo: " & m_tbGruppi(CInt(m_OldIndex))("DATA_A_GEN") & " Partenza: " & m_tbGruppi(CInt(m_OldIndex))("DATA_P_GEN") & Environment.NewLine
-                    Dim sVoucher As String = IIf(IsDBNull(m_tbGruppi(CInt(m_OldIndex))("N_VOUCHER")), "", m_tbGruppi(CInt(m_OldIndex))("N_VOUCHER"))
+                    sVal = "Gruppo:" & m_tbGruppi(m_iCurrGruppo)("GRUPPO_APPART") & Environment.NewLine
+                    sVal &= "Arrivo: " & m_tbGruppi(m_iCurrGruppo)("DATA_A_GEN") & " Partenza: " & m_tbGruppi(m_iCurrGruppo)("DATA_P_GEN") & Environment.NewLine
+                    Dim sVoucher As String = IIf(IsDBNull(m_tbGruppi(m_iCurrGruppo)("N_VOUCHER")), "", m_tbGruppi(m_iCurrGruppo)("N_VOUCHER"))
                     If Len(sIntestGruppo) > 0 Or Len(sVoucher) > 0 Then
                         sVal &= sIntestGruppo & " N. Voucher: " & sVoucher
                     End If
@@ -86,10 +86,10 @@ Partial Public Class clsPrinter
             Try
                 'mi salvo la parte selezionata dalla tabella schede filtrndola per REFERTE da selct e denomianzione 
                 m_tbTmpSchede = (From dtRow As DataRow In m_tbSchede _
-                                Where dtRow("GRUPPO_APPART").Equals(m_tbGruppi.Rows(CInt(m_OldIndex))("GRUPPO_APPART")) And _
-                                 dtRow("DATA_A_GEN").Equals(m_tbGruppi.Rows(CInt(m_OldIndex))("DATA_A_GEN")) And _
-                                 dtRow("DATA_P_GEN").Equals(m_tbGruppi.Rows(CInt(m_OldIndex))("DATA_P_GEN")) And _
-                                 IIf(m_tbGruppi.Rows(CInt(m_OldIndex))("TIPODA").Equals("D"), dtRow("CODICE_DITTA").Equals(m_tbGruppi.Rows(CInt(m_OldIndex))("COD_DIT_AGE")), dtRow("COD_LIST_AGE").Equals(IIf(Not IsDBNull(m_tbGruppi.Rows(CInt(m_OldIndex))("COD_DIT_AGE")), shCampo(m_tbGruppi.Rows(CInt(m_OldIndex))("COD_DIT_AGE")), m_tbGruppi.Rows(CInt(m_OldIndex))("COD_DIT_AGE")))) _
+                                Where dtRow("GRUPPO_APPART").Equals(m_tbGruppi.Rows(m_iCurrGruppo)("GRUPPO_APPART")) And _
+                                 dtRow("DATA_A_GEN").Equals(m_tbGruppi.Rows(m_iCurrGruppo)("DATA_A_GEN")) And _
+                                 dtRow("DATA_P_GEN").Equals(m_tbGruppi.Rows(m_iCurrGruppo)("DATA_P_GEN")) And _
+                                 IIf(m_tbGruppi.Rows(m_iCurrGruppo)("TIPODA").Equals("D"), dtRow("CODICE_DITTA").Equals(m_tbGruppi.Rows(m_iCurrGruppo)("COD_DIT_AGE")), dtRow("COD_LIST_AGE").Equals(IIf(Not IsDBNull(m_tbGruppi.Rows(m_iCurrGruppo)("COD_DIT_AGE")), shCampo(m_tbGruppi.Rows(m_iCurrGruppo)("COD_DIT_AGE")), m_tbGruppi.Rows(m_iCurrGruppo)("COD_DIT_AGE")))) _
                                 Select dtRow).CopyToDataTable
             Catch ex As Exception
                 ' CopyToDataTable throws when no row matches, so an empty table stands in and
@@ -99,7 +99,7 @@ Partial Public Class clsPrinter
 
 
             'faccio partire i messaggi dal primo gruppo cui riga va inserita n. 2 
-            Dim iNewOldRow As Integer = 0
+            Dim iLastRowDrawn As Integer = 0
             'faccio partire il ciclio stampando i dati solo se la riga é visibile
 
             For Each arColumn As KeyValuePair(Of String, Integer) In m_arrColumns
@@ -134,7 +134,7 @@ Partial Public Class clsPrinter
                         Me.m_OldColIndex += 1
                         If (PrinterSettings.PrintRange <> PrintRange.SomePages) Or (m_iFromPage <= m_iTotalPages And m_iToPage >= m_iTotalPages) Then
                             'inizio a scrivere 
-                            m_Rect = New Rectangle(CInt(m_iWSumCol - arColumn.Value), iTop, arColumn.Value, m_iHGridColHeader)
+                            m_Rect = New Rectangle(m_iWSumCol - arColumn.Value, iTop, arColumn.Value, m_iHGridColHeader)
 
                             Using brFondo As New SolidBrush(m_tdbGrid.p_GridHeaderTextBackColor), brTesto As New SolidBrush(m_tdbGrid.p_GridHeaderTextColor)
                                 'disegno riquadro intestazione
@@ -146,28 +146,28 @@ Partial Public Class clsPrinter
                         End If
                         ' Rows start just under this column's header cell.
                         iTop += m_iHGridColHeader
-                        ' Starts from m_OldIndex2, the row after the last one that fit on the
+                        ' Starts from m_iFirstSchedaRow, the row after the last one that fit on the
                         ' previous page.
-                        For iRow = m_OldIndex2 To m_tbTmpSchede.Rows.Count - 1
+                        For iRow = m_iFirstSchedaRow To m_tbTmpSchede.Rows.Count - 1
 
                             Select Case arColumn.Key
                                 Case "N. Camera"
-                                    sValPax = m_tbTmpSchede.Rows(iRow)("N_CAMERA")
+                                    sValCella = m_tbTmpSchede.Rows(iRow)("N_CAMERA")
                                 Case "Tipologia"
 
-                                    sValPax = IIf(IsDBNull(m_tbTmpSchede.Rows(iRow)("TIPO")), "", m_tbTmpSchede.Rows(iRow)("TIPO"))
+                                    sValCella = IIf(IsDBNull(m_tbTmpSchede.Rows(iRow)("TIPO")), "", m_tbTmpSchede.Rows(iRow)("TIPO"))
 
                                 Case "N. Pax"
 
-                                    sValPax = IIf(IsDBNull(m_tbTmpSchede.Rows(iRow)("PERSONE_INT")), "", m_tbTmpSchede.Rows(iRow)("PERSONE_INT"))
+                                    sValCella = IIf(IsDBNull(m_tbTmpSchede.Rows(iRow)("PERSONE_INT")), "", m_tbTmpSchede.Rows(iRow)("PERSONE_INT"))
                                     ' Val of "" is 0, so a missing pax count adds nothing to
                                     ' the group total.
-                                    m_iPaxTot += Val(sValPax)
+                                    m_iPaxTot += Val(sValCella)
 
 
                                 Case "Tratt."
 
-                                    sValPax = m_tbTmpSchede.Rows(iRow)("DESCRIZIONE")
+                                    sValCella = m_tbTmpSchede.Rows(iRow)("DESCRIZIONE")
 
 
                                 Case "Tot Soggiorno"
@@ -177,35 +177,35 @@ Partial Public Class clsPrinter
                                     ' The group total is reset only once the whole group is
                                     ' printed.
                                     m_cRettaTotGruppo += cTot
-                                    sValPax = Format(cTot, "C")
+                                    sValCella = Format(cTot, "C")
 
 
                                 Case Else
 
-                                    Dim sTempAge As String
-                                    Dim field As String
+                                    Dim sNumPeriodo As String
+                                    Dim sPrefissoCampo As String
                                     ' Column key "Listino X" reads field LISTINO_X and "Retta
                                     ' X" reads RETTA_X; for example "Retta 2" reads RETTA_2.
                                     If arColumn.Key.Contains("Listino") Then
-                                        sTempAge = Trim(arColumn.Key.Replace("Listino", ""))
-                                        field = "LISTINO_"
+                                        sNumPeriodo = Trim(arColumn.Key.Replace("Listino", ""))
+                                        sPrefissoCampo = "LISTINO_"
                                     ElseIf arColumn.Key.Contains("Retta") Then
-                                        sTempAge = Trim(arColumn.Key.Replace("Retta", ""))
-                                        field = "RETTA_"
+                                        sNumPeriodo = Trim(arColumn.Key.Replace("Retta", ""))
+                                        sPrefissoCampo = "RETTA_"
                                     End If
 
-                                    sValPax = Format(IIf(IsDBNull(m_tbTmpSchede.Rows(iRow)(field & sTempAge)), "", m_tbTmpSchede.Rows(iRow)(field & sTempAge)), "C")
+                                    sValCella = Format(IIf(IsDBNull(m_tbTmpSchede.Rows(iRow)(sPrefissoCampo & sNumPeriodo)), "", m_tbTmpSchede.Rows(iRow)(sPrefissoCampo & sNumPeriodo)), "C")
 
                             End Select
 
                             If (PrinterSettings.PrintRange <> PrintRange.SomePages) Or (m_iFromPage <= m_iTotalPages And m_iToPage >= m_iTotalPages) Then
-                                m_Rect = New Rectangle(CInt(m_iWSumCol - arColumn.Value), iTop, arColumn.Value, m_iHGridColHeader)
+                                m_Rect = New Rectangle(m_iWSumCol - arColumn.Value, iTop, arColumn.Value, m_iHGridColHeader)
                                 ' The colours alternate on the row index within the group's
                                 ' own table, not on the position on the page.
                                 Using brRiga As New SolidBrush(If(iRow Mod 2 = 0, m_tdbGrid.p_EvenRowColor, m_tdbGrid.p_OddRowColor)), brTesto As New SolidBrush(m_tdbGrid.p_GridTextColor)
                                     e.Graphics.FillRectangle(brRiga, m_Rect)
                                     'disegno il cotorno intorno al label che metteremo come campo
-                                    e.Graphics.DrawString(sValPax, m_tdbGrid.Font, brTesto, m_Rect, m_StrFormat)
+                                    e.Graphics.DrawString(sValCella, m_tdbGrid.Font, brTesto, m_Rect, m_StrFormat)
                                 End Using
                                 System.Windows.Forms.ControlPaint.DrawBorder(e.Graphics, m_Rect, m_tdbGrid.p_GridDivederColor, ButtonBorderStyle.Solid)
                             End If
@@ -217,7 +217,7 @@ Partial Public Class clsPrinter
                                 If iTop + m_iSingleRowHeight > m_iHPrintableArea - m_iHFooter - 5 Then
                                     ' Keeps the last row drawn, so the next page resumes at
                                     ' the row after it.
-                                    iNewOldRow = iRow
+                                    iLastRowDrawn = iRow
                                     Exit For
                                 End If
                             End If
@@ -237,9 +237,9 @@ Partial Public Class clsPrinter
             Next
             ' Rows are left over, so the group continues on the next page from its first
             ' column.
-            If iNewOldRow > 0 Then
+            If iLastRowDrawn > 0 Then
                 'incremento posizione verticale
-                m_OldIndex2 = CInt(iNewOldRow + 1)
+                m_iFirstSchedaRow = iLastRowDrawn + 1
                 Me.m_OldColIndex = 0
 
                 If Not PrinterSettings.PrintRange = PrintRange.SomePages Then
@@ -282,7 +282,7 @@ Partial Public Class clsPrinter
                 'chiudo la stampa 
                 'faccio lo spint verticale 
 
-                m_OldIndex2 = 0
+                m_iFirstSchedaRow = 0
                 ' Pax and stay totals are per group and must be cleared before the next group
                 ' adds to them.
                 m_cRettaTotGruppo = 0
@@ -290,9 +290,9 @@ Partial Public Class clsPrinter
                 m_bPrint = True
 
 
-                Me.m_OldIndex += 1
+                Me.m_iCurrGruppo += 1
                 ' More groups remain, so the next page starts with a heading.
-                If Me.m_OldIndex < m_tbGruppi.Rows.Count Then
+                If Me.m_iCurrGruppo < m_tbGruppi.Rows.Count Then
                     If Not PrinterSettings.PrintRange = PrintRange.SomePages Then
 
                     ElseIf Me.m_iTotalPages >= Me.m_iToPage Then
@@ -302,7 +302,7 @@ Partial Public Class clsPrinter
 
                 Else
                     'reinizializzo l'indice dei gruppi 
-                    Me.m_OldIndex = 0
+                    Me.m_iCurrGruppo = 0
                     Exit Sub
                 End If
             End If
@@ -334,19 +334,19 @@ SaltoPagina:
     ''' </summary>
     Private Function bPrintListinoRetta(ByVal sColumn As String) As Boolean
 
-        Dim sTempAge As String = ""
-        Dim field As String = ""
+        Dim sNumPeriodo As String = ""
+        Dim sPrefissoCampo As String = ""
         If sColumn.Contains("Listino") Then
-            sTempAge = sColumn.Replace("Listino", "")
-            field = "LISTINO_"
+            sNumPeriodo = sColumn.Replace("Listino", "")
+            sPrefissoCampo = "LISTINO_"
         ElseIf sColumn.Contains("Retta") Then
-            sTempAge = sColumn.Replace("Retta", "")
-            field = "RETTA_"
+            sNumPeriodo = sColumn.Replace("Retta", "")
+            sPrefissoCampo = "RETTA_"
         Else
             Return True
         End If
 
-        sTempAge = Trim(sTempAge)
+        sNumPeriodo = Trim(sNumPeriodo)
 
 
         Dim iTrovati As Integer
@@ -354,7 +354,7 @@ SaltoPagina:
         Try
 
             iTrovati = (From dtRow As DataRow In m_tbTmpSchede
-                        Where Not IsDBNull(dtRow(field & sTempAge)) AndAlso dtRow(field & sTempAge) <> 0 AndAlso dtRow(field & sTempAge) <> -2000000000
+                        Where Not IsDBNull(dtRow(sPrefissoCampo & sNumPeriodo)) AndAlso dtRow(sPrefissoCampo & sNumPeriodo) <> 0 AndAlso dtRow(sPrefissoCampo & sNumPeriodo) <> -2000000000
                         Select dtRow).ToList.Count()
 
         Catch ex As Exception
@@ -363,7 +363,7 @@ SaltoPagina:
             iTrovati = 0
         End Try
 
-        Return CType(iTrovati > 0, Boolean)
+        Return iTrovati > 0
 
     End Function
 

@@ -93,8 +93,8 @@ Partial Public Class clsPrinter
     Private m_OldColIndex As Integer
     Private m_OldRowIndex As Integer
     Private m_iNewPageInterupt As Integer = -1
-    Private m_OldIndex As Int16
-    Private m_OldIndex2 As Int16
+    Private m_iCurrGruppo As Int16
+    Private m_iFirstSchedaRow As Int16
     Private m_iCurrSplit As Integer
     Private m_iSumColCurrSplit As Integer
     Private m_iLastSplitX As Integer

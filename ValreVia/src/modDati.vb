@@ -193,7 +193,7 @@ Module modDati
         Dim i As Integer
         Dim dTot As Decimal = 0
         Dim dRetta As Decimal
-        Dim iRetta As Integer
+        Dim iGiorni As Integer
 
         ' Each period ends where the next one starts, or at DATA_P_GEN. For example, with periods
         ' starting on day 1 and day 5, departure on day 8, and rates 50 and 60, the total is 4 x
@@ -225,16 +225,16 @@ Module modDati
 
                 ' A period that starts and ends on the same date counts as one day.
                 If dal = al Then
-                    iRetta = 1
+                    iGiorni = 1
                 Else
-                    iRetta = DateDiff(DateInterval.Day, CDate(dal), CDate(al))
+                    iGiorni = DateDiff(DateInterval.Day, CDate(dal), CDate(al))
                 End If
 
                 If CBool(dtRow("PACCHETTO")) Then
                     'caso che il periodo sia di tipo prezzo pacchetto cioè che non vada moltiplicato il prezzo per il numero di giorni
                     dTot += dRetta
                 Else
-                    dTot += (dRetta * iRetta)
+                    dTot += (dRetta * iGiorni)
                 End If
 
             End If
