@@ -11,7 +11,7 @@ Partial Public Class clsPrinter
 
 #Region "FUNZIONI GRAFICA"
 
-    Private Function DisegnaCella(ByRef e As PrintPageEventArgs, ByVal sTesto As String, ByVal cellType As CELLTYPE) As Boolean
+    Private Function DisegnaCella(ByRef e As PrintPageEventArgs, ByVal sTesto As String, ByVal eCellType As CELLTYPE) As Boolean
 
         ' The alignment is reset to Center on every call, so the Far alignment set for TataleSpese
         ' does not carry over to the next cell.
@@ -59,7 +59,7 @@ Partial Public Class clsPrinter
         End If
         ' ************** SELEZIONE STILE  ****************
         If m_bPrint Then
-            Select Case cellType
+            Select Case eCellType
                 Case CELLTYPE.Title
                     Me.ImpostaFont(Me.Font.FontFamily.ToString, 10, True, False, False)
                 Case CELLTYPE.Totali
@@ -73,7 +73,7 @@ Partial Public Class clsPrinter
 
 
             ' ************** DISEGNA CELLA ****************** 
-            Select Case cellType
+            Select Case eCellType
                 Case CELLTYPE.Title
                     ' The fill comes before the outline, so the gray does not cover the border.
                     e.Graphics.FillRectangle(Brushes.LightGray, m_Rect)
@@ -103,7 +103,7 @@ Partial Public Class clsPrinter
         Return True
     End Function
 
-    Private Function DisegnaCella(ByRef gfx As PdfSharp.Drawing.XGraphics, ByVal sTesto As String, ByVal cellType As CELLTYPE) As Boolean
+    Private Function DisegnaCella(ByRef gfx As PdfSharp.Drawing.XGraphics, ByVal sTesto As String, ByVal eCellType As CELLTYPE) As Boolean
 
         ' The alignment is reset on every call, so the Far alignment of TataleSpese affects only
         ' that cell.
@@ -117,16 +117,16 @@ Partial Public Class clsPrinter
         Dim myFont As PdfSharp.Drawing.XFont
         ' Right end of the line drawn where the page breaks: the page width in points minus the
         ' printer's hard margin on both sides.
-        Dim iWidht As Integer = m_CurrentPage.Width.Point - (m_NetPrinter.DefaultPageSettings.HardMarginX * 2)
+        Dim iWidth As Integer = m_CurrentPage.Width.Point - (m_NetPrinter.DefaultPageSettings.HardMarginX * 2)
 
         ' NB: Nel caso Y dell'elemento supera la giacenza:
         If m_iCurrY + m_XRect.Height > m_CurrentPage.Height.Point Then
-            gfx.DrawLine(PdfSharp.Drawing.XPens.Black, CInt(m_XRect.X), CInt(m_XRect.Y), iWidht, CInt(m_XRect.Y))
+            gfx.DrawLine(PdfSharp.Drawing.XPens.Black, CInt(m_XRect.X), CInt(m_XRect.Y), iWidth, CInt(m_XRect.Y))
             Return False
         End If
 
         ' ************** SELEZIONE STILE  ****************
-        Select Case cellType
+        Select Case eCellType
             Case CELLTYPE.Title
                 myFont = New PdfSharp.Drawing.XFont("Arial", 10, PdfSharp.Drawing.XFontStyleEx.Bold)
             Case CELLTYPE.Totali
@@ -139,7 +139,7 @@ Partial Public Class clsPrinter
         End Select
 
         ' ************** DISEGNA CELLA ****************** 
-        Select Case cellType
+        Select Case eCellType
             Case CELLTYPE.Title
                 gfx.DrawRectangle(PdfSharp.Drawing.XBrushes.SlateGray, m_XRect)
                 gfx.DrawRectangle(PdfSharp.Drawing.XPens.Black, m_XRect)
@@ -174,7 +174,6 @@ Partial Public Class clsPrinter
 #Region "FUNZIONI"
 
     Private Function GetDoubleValue(ByVal sStr As String) As Double
-        Dim cultInfo As System.Globalization.CultureInfo = System.Globalization.CultureInfo.CurrentCulture
         Dim dValReturn As Double
         Try
             ' A "-" anywhere, including a trailing one, makes the result negative. Every "-" is
@@ -232,7 +231,7 @@ Partial Public Class clsPrinter
         ' Every value below is reset here because BeginPrint runs again for each preview and each
         ' print of the same document.
         m_CurrPage = 0
-        m_iTotalPages = 0
+        m_iPageIndex = 0
         m_iPageCol = 1
         m_iPageRow = 1
 
@@ -346,16 +345,16 @@ Partial Public Class clsPrinter
                         .m_cellStyle = (From cell As TdbGridNet.clsGridCellStyle In m_tdbGrid.p_lstCellStyle
                                  Where cell.iRowIndex = idx And cell.iColIndex = iCol Select cell).ToList()
 
-                        Dim sProva As String = .GridCellValue(idx, iCol).ToString
+                        Dim sCellText As String = .GridCellValue(idx, iCol).ToString
                         ' Only the first style that matches this cell is used. If it has no font,
                         ' the grid font is used instead.
                         If m_cellStyle.Count > 0 AndAlso m_cellStyle(0).Font IsNot Nothing Then
-                            If iHRow < (TextRenderer.MeasureText(sProva, m_cellStyle(0).Font).Height) Then
-                                iHRow = (TextRenderer.MeasureText(sProva, m_cellStyle(0).Font).Height) + 4
+                            If iHRow < (TextRenderer.MeasureText(sCellText, m_cellStyle(0).Font).Height) Then
+                                iHRow = (TextRenderer.MeasureText(sCellText, m_cellStyle(0).Font).Height) + 4
                             End If
                         Else
-                            If iHRow < (TextRenderer.MeasureText(sProva, m_tdbGrid.Font).Height) Then
-                                iHRow = (TextRenderer.MeasureText(sProva, m_tdbGrid.Font).Height) + 4
+                            If iHRow < (TextRenderer.MeasureText(sCellText, m_tdbGrid.Font).Height) Then
+                                iHRow = (TextRenderer.MeasureText(sCellText, m_tdbGrid.Font).Height) + 4
                             End If
                         End If
                     End With

@@ -14,9 +14,9 @@ Partial Public Class clsPrinter
         End With
 
 
-        Dim lastrowindex As Integer
+        Dim iNextPageFirstRow As Integer
 ' Target of the GoTo that lays out pages skipped by the page range within the same PrintPage call.
-' lastrowindex is declared above it, so a value set by a page break is still seen after jumping
+' iNextPageFirstRow is declared above it, so a value set by a page break is still seen after jumping
 ' back.
 InizioPagina:
         'Prepare the formatting variables
@@ -29,10 +29,10 @@ InizioPagina:
         'Imposta bordo margini
         If (PrinterSettings.PrintRange = PrintRange.SomePages) Then
             ' Every drawing call and transform is wrapped in this same test, m_iFromPage <=
-            ' m_iTotalPages <= m_iToPage, with m_iTotalPages as the current page number. Pages
+            ' m_iPageIndex <= m_iToPage, with m_iPageIndex as the current page number. Pages
             ' outside the range are still laid out so the row and column positions advance, but
             ' they leave the Graphics untouched.
-            If (m_iFromPage <= m_iTotalPages And m_iToPage >= m_iTotalPages) Then
+            If (m_iFromPage <= m_iPageIndex And m_iToPage >= m_iPageIndex) Then
                 ImpostaMarginistampa(e)
             End If
         Else
@@ -44,7 +44,7 @@ InizioPagina:
         ' Header entries start at index 1; index 0 is not printed.
         For i As Integer = 1 To m_sPgH.Count - 1
             If (PrinterSettings.PrintRange = PrintRange.SomePages) Then
-                If (m_iFromPage <= m_iTotalPages And m_iToPage >= m_iTotalPages) Then
+                If (m_iFromPage <= m_iPageIndex And m_iToPage >= m_iPageIndex) Then
                     e.Graphics.DrawString(m_sPgH(i), m_fntGridHeader, Brushes.Black, 0, sumHeaderRow)
                 End If
             Else
@@ -54,7 +54,7 @@ InizioPagina:
         Next
         If m_bDebug Then MessageBox.Show("FINE HEADER")
         If (PrinterSettings.PrintRange = PrintRange.SomePages) Then
-            If (m_iFromPage <= m_iTotalPages And m_iToPage >= m_iTotalPages) Then
+            If (m_iFromPage <= m_iPageIndex And m_iToPage >= m_iPageIndex) Then
                 ' All grid coordinates below are relative to this origin, 5 px above the page
                 ' header height m_iHHeader.
                 e.Graphics.TranslateTransform(0, m_iHHeader - 5)
@@ -86,7 +86,7 @@ InizioPagina:
                 ' and a data rect from 0 to 105.
                 m_Rect = New Rectangle(m_iWSumCol - m_tdbGrid.ColWidth(n) - 6, sumGridHeaderCol, m_tdbGrid.ColWidth(n) + 7, m_iHGridColHeader)
                 If (PrinterSettings.PrintRange = PrintRange.SomePages) Then
-                    If (m_iFromPage <= m_iTotalPages And m_iToPage >= m_iTotalPages) Then
+                    If (m_iFromPage <= m_iPageIndex And m_iToPage >= m_iPageIndex) Then
                         'Print the header cell
                         If (Not m_tdbGrid.p_bSfondoBianco) Then
                             e.Graphics.FillRectangle(New SolidBrush(m_tdbGrid.p_GridHeaderTextBackColor), m_Rect)
@@ -126,21 +126,21 @@ InizioPagina:
                     ' the footer row. The page's first record is always drawn, so one taller
                     ' than the page has a page to itself.
                     If r > m_OldRowIndex AndAlso ((sumGridHeaderCol + m_lstRowHeight(r) * m_iPageCol + m_iHGridColHeader * m_iPageCol) >= m_iHPrintableArea) Then
-                        ' lastrowindex is the first row left for the next page. It is only set on
+                        ' iNextPageFirstRow is the first row left for the next page. It is only set on
                         ' a break, so when all rows fit it keeps its earlier value.
-                        lastrowindex = r
+                        iNextPageFirstRow = r
                         m_iHSumRow = 0
                         Exit For
                     End If
                 Else
 
                     If r > m_OldRowIndex AndAlso sumGridHeaderCol + m_lstRowHeight(r) * m_iPageCol >= m_iHPrintableArea Then
-                        lastrowindex = r
+                        iNextPageFirstRow = r
                         m_iHSumRow = 0
                         Exit For
                     End If
                 End If
-                Dim sumGridRowCol As Short = 0
+                Dim iRecordLine As Short = 0
                 For c As Integer = 0 To m_tdbGrid.Columns.Count - 1
 
 
@@ -150,7 +150,7 @@ InizioPagina:
                     ' over N lines uses N times its row height.
                     If m_iWSumCol >= Me.iGetPrinterWidth Then
                         m_iWSumCol = m_tdbGrid.ColWidth(c) + 5
-                        sumGridRowCol += 1
+                        iRecordLine += 1
                         sumGridHeaderCol = sumGridHeaderCol + m_lstRowHeight(r)
                     End If
 
@@ -171,7 +171,7 @@ InizioPagina:
                     Dim formtext As String
                     formtext = FormattedText(GridCellValue(r, c), m_tdbGrid.Columns(c).NumberFormat.ToString.ToLower)
                     If (PrinterSettings.PrintRange = PrintRange.SomePages) Then
-                        If (m_iFromPage <= m_iTotalPages And m_iToPage >= m_iTotalPages) Then
+                        If (m_iFromPage <= m_iPageIndex And m_iToPage >= m_iPageIndex) Then
                             ' With p_bSfondoBianco set, cells get no fill and text is black; only
                             ' the grid lines keep m_clrColLIne.
                             If (Not m_tdbGrid.p_bSfondoBianco) Then
@@ -183,10 +183,10 @@ InizioPagina:
                                     e.Graphics.FillRectangle(New SolidBrush(m_tdbGrid.p_OddRowColor), m_Rect)
                                 End If
                                 If m_iPageCol > 1 Then
-                                    ' sumGridRowCol is the line of the wrapped record being drawn.
+                                    ' iRecordLine is the line of the wrapped record being drawn.
                                     ' With more than one line, the top, middle and bottom lines
                                     ' get their own border styles so the lines read as one record.
-                                    Select Case sumGridRowCol
+                                    Select Case iRecordLine
                                         Case 0
                                             DrawBorder(e.Graphics, m_Rect, BORDERSTYLE.STYLETOP)
                                         Case Is < m_iPageCol - 1
@@ -248,7 +248,7 @@ InizioPagina:
                             End If
 
                             If m_iPageCol > 1 Then
-                                Select Case sumGridRowCol
+                                Select Case iRecordLine
                                     Case 0
                                         DrawBorder(e.Graphics, m_Rect, BORDERSTYLE.STYLETOP)
                                     Case Is < m_iPageCol - 1
@@ -321,7 +321,7 @@ InizioPagina:
                         sumGridHeaderCol = sumGridHeaderCol + m_iHGridColHeader
                     End If
                     If (PrinterSettings.PrintRange = PrintRange.SomePages) Then
-                        If (m_iFromPage <= m_iTotalPages And m_iToPage >= m_iTotalPages) Then
+                        If (m_iFromPage <= m_iPageIndex And m_iToPage >= m_iPageIndex) Then
                             m_Rect = New Rectangle(m_iWSumCol - m_tdbGrid.ColWidth(c) - 5, sumGridHeaderCol, m_tdbGrid.ColWidth(c) + 5, m_iHGridColHeader)
 
                             e.Graphics.FillRectangle(Brushes.LightGray, m_Rect)
@@ -369,7 +369,7 @@ InizioPagina:
             '----------------------------------------Stampa un po' di colonne--------------------------------------
             m_iWSumCol = 0
             m_iLastSplitX = 0
-            m_listIndex.Clear()
+            m_lstGroupFirstCols.Clear()
             '----------CONTINIAMO CON L'ALTA PARTE DELLA TABELLA
             If m_bDebug Then MessageBox.Show("SPLIT")
             ' Group captions are printed only when there is more than one split. m_iCurrSplit and
@@ -383,7 +383,7 @@ InizioPagina:
                     ' column pass below adds the same 8 px gap before it, keeping captions above
                     ' their columns.
                     If c = m_iSumColCurrSplit And m_iWSumCol > 0 Then
-                        m_listIndex.Add(c)
+                        m_lstGroupFirstCols.Add(c)
                     End If
                     m_iWSumCol += m_tdbGrid.ColWidth(c) + 5
                     If m_iWSumCol >= Me.iGetPrinterWidth Then
@@ -395,7 +395,7 @@ InizioPagina:
                         ' A fragment 10 px wide or less is left without a caption.
                         If m_Rect.Width > 10 Then
                             If (PrinterSettings.PrintRange = PrintRange.SomePages) Then
-                                If (m_iFromPage <= m_iTotalPages And m_iToPage >= m_iTotalPages) Then
+                                If (m_iFromPage <= m_iPageIndex And m_iToPage >= m_iPageIndex) Then
                                     e.Graphics.FillRectangle(Brushes.LightGray, m_Rect)
                                     e.Graphics.DrawString(m_tdbGrid.Splits(m_iCurrSplit).Caption, m_tdbGrid.Font, Brushes.Black, m_Rect, m_StrFormat)
                                     ControlPaint.DrawBorder(e.Graphics, m_Rect, Color.LightGray, ButtonBorderStyle.Outset)
@@ -413,7 +413,7 @@ InizioPagina:
                     If c = m_iSumColCurrSplit + m_tdbGrid.Splits(m_iCurrSplit).SplitSize - 1 Then
                         m_Rect = New Rectangle(m_iLastSplitX, 0, (m_iWSumCol - m_iLastSplitX), m_iHGridColHeader)
                         If (PrinterSettings.PrintRange = PrintRange.SomePages) Then
-                            If (m_iFromPage <= m_iTotalPages And m_iToPage >= m_iTotalPages) Then
+                            If (m_iFromPage <= m_iPageIndex And m_iToPage >= m_iPageIndex) Then
                                 e.Graphics.FillRectangle(Brushes.LightGray, m_Rect)
                                 e.Graphics.DrawString(m_tdbGrid.Splits(m_iCurrSplit).Caption, m_tdbGrid.Font, Brushes.Black, m_Rect, m_StrFormat)
                                 ControlPaint.DrawBorder(e.Graphics, m_Rect, Color.LightGray, ButtonBorderStyle.Outset)
@@ -432,7 +432,7 @@ InizioPagina:
                     End If
                 Next
                 If (PrinterSettings.PrintRange = PrintRange.SomePages) Then
-                    If (m_iFromPage <= m_iTotalPages And m_iToPage >= m_iTotalPages) Then
+                    If (m_iFromPage <= m_iPageIndex And m_iToPage >= m_iPageIndex) Then
                         ' Pushes the header and rows below the caption row. This also moves
                         ' everything drawn later on this page, including the page footer.
                         e.Graphics.TranslateTransform(0, m_iHGridColHeader)
@@ -452,7 +452,7 @@ InizioPagina:
             For c As Integer = Me.m_OldColIndex To m_tdbGrid.Columns.Count - 1
                 If (m_bDebug) Then MessageBox.Show("STAMPO COLONNA " & c)
                 'se è un raggruppamento 
-                If m_listIndex.Contains(c) Then
+                If m_lstGroupFirstCols.Contains(c) Then
                     ' Matches the 8 px gap left between groups in the caption row.
                     m_iWSumCol += m_tdbGrid.ColWidth(c) + 5 + 8
                 Else
@@ -472,7 +472,7 @@ InizioPagina:
                 ' sumGridHeaderCol as the y position inside one column.
                 m_Rect = New Rectangle(m_iWSumCol - m_tdbGrid.ColWidth(c) - 6, sumGridHeaderCol, m_tdbGrid.ColWidth(c) + 7, m_iHGridColHeader)
                 If (PrinterSettings.PrintRange = PrintRange.SomePages) Then
-                    If (m_iFromPage <= m_iTotalPages And m_iToPage >= m_iTotalPages) Then
+                    If (m_iFromPage <= m_iPageIndex And m_iToPage >= m_iPageIndex) Then
                         If (Not m_tdbGrid.p_bSfondoBianco) Then
                             e.Graphics.FillRectangle(New SolidBrush(m_tdbGrid.p_GridHeaderTextBackColor), m_Rect)
                             e.Graphics.DrawString(m_tdbGrid.Columns(c).Caption, m_tdbGrid.Font, _
@@ -517,29 +517,29 @@ InizioPagina:
                     ' Unlike wrap mode, the row's height is added before the test, so a row is
                     ' drawn only if it ends inside the area, or if it is the page's first row. Room
                     ' is kept for the header and, with footers, one footer line.
-                    m_iHSumRow += CInt(m_lstRowHeight(r))
+                    m_iHSumRow += m_lstRowHeight(r)
                     If m_tdbGrid.ColumnFooters Then
                         If r > Me.m_OldRowIndex AndAlso (m_iHSumRow + (m_iHGridColHeader * 2)) >= m_iHPrintableArea Then
-                            lastrowindex = r
+                            iNextPageFirstRow = r
                             m_iHSumRow = 0
                             Exit For
                         End If
                     Else
                         If r > Me.m_OldRowIndex AndAlso (m_iHSumRow + m_iHGridColHeader) >= m_iHPrintableArea Then
-                            lastrowindex = r
+                            iNextPageFirstRow = r
                             m_iHSumRow = 0
                             Exit For
                         End If
                     End If
                     m_cellStyle = m_tdbGrid.p_lstCellStyle.Where(Function(cell) cell.iRowIndex = r And cell.iColIndex = c).Select(Function(cell) cell).ToList
-                    m_Rect = New Rectangle(m_iWSumCol - m_tdbGrid.ColWidth(c) - 5, sumGridHeaderCol, m_tdbGrid.ColWidth(c) + 5, CInt(m_lstRowHeight(r)))
+                    m_Rect = New Rectangle(m_iWSumCol - m_tdbGrid.ColWidth(c) - 5, sumGridHeaderCol, m_tdbGrid.ColWidth(c) + 5, m_lstRowHeight(r))
                     Dim formtext As String
                     formtext = FormattedText(GridCellValue(r, c), m_tdbGrid.Columns(c).NumberFormat.ToString.ToLower)
 
 
 
                     If (PrinterSettings.PrintRange = PrintRange.SomePages) Then
-                        If (m_iFromPage <= m_iTotalPages And m_iToPage >= m_iTotalPages) Then
+                        If (m_iFromPage <= m_iPageIndex And m_iToPage >= m_iPageIndex) Then
 
                             If (Not m_tdbGrid.p_bSfondoBianco) Then
                                 If r Mod 2 = 0 Then
@@ -625,12 +625,12 @@ InizioPagina:
                             End If
                         End If
                     End If
-                    sumGridHeaderCol += CInt(m_lstRowHeight(r))
+                    sumGridHeaderCol += m_lstRowHeight(r)
                     If m_bDebug Then MessageBox.Show("FINE STAMPO CELLA COLONNA " & c & " RIGA " & r)
                 Next
                 'Stamp the footer
                 If (PrinterSettings.PrintRange = PrintRange.SomePages) Then
-                    If (m_iFromPage <= m_iTotalPages And m_iToPage >= m_iTotalPages) Then
+                    If (m_iFromPage <= m_iPageIndex And m_iToPage >= m_iPageIndex) Then
                         If m_tdbGrid.ColumnFooters Then
                             If m_bDebug Then MessageBox.Show("STAMPO FOOTER COLONNA " & c)
                             Dim formtext As String
@@ -669,7 +669,7 @@ InizioPagina:
         End If
         '----------------
         If (PrinterSettings.PrintRange = PrintRange.SomePages) Then
-            If (m_iFromPage <= m_iTotalPages And m_iToPage >= m_iTotalPages) Then
+            If (m_iFromPage <= m_iPageIndex And m_iToPage >= m_iPageIndex) Then
                 ' Moves the origin below the grid area; the page footer is placed from there.
                 e.Graphics.TranslateTransform(0, m_iHPrintableArea)
             End If
@@ -677,14 +677,14 @@ InizioPagina:
             e.Graphics.TranslateTransform(0, m_iHPrintableArea)
         End If
         If (PrinterSettings.PrintRange = PrintRange.SomePages) Then
-            If (m_iFromPage <= m_iTotalPages And m_iToPage >= m_iTotalPages) Then
+            If (m_iFromPage <= m_iPageIndex And m_iToPage >= m_iPageIndex) Then
                 If m_bDebug Then MessageBox.Show("STAMPO FOOTER PAGINA")
                 Dim yoff As Integer
                 ' Page footer text starts below the column footer band: m_iPageCol lines of it in
                 ' wrap mode, one line otherwise, none without footers.
                 If (m_tdbGrid.ColumnFooters) Then
                     If (m_tdbGrid.p_bStampaColonnePiuRighe) Then
-                        yoff = CInt(m_iHGridColHeader * m_iPageCol)
+                        yoff = m_iHGridColHeader * m_iPageCol
                     Else
                         yoff = m_iHGridColHeader
                     End If
@@ -704,7 +704,7 @@ InizioPagina:
             Dim yoff As Integer
             If (m_tdbGrid.ColumnFooters) Then
                 If (m_tdbGrid.p_bStampaColonnePiuRighe) Then
-                    yoff = CInt(m_iHGridColHeader * m_iPageCol)
+                    yoff = m_iHGridColHeader * m_iPageCol
                 Else
                     yoff = m_iHGridColHeader
                 End If
@@ -724,10 +724,10 @@ InizioPagina:
             ' Wrap mode only pages downwards, since every column fits across the page by wrapping.
             ' m_CurrPage counts the vertical pages here against m_iPageRow.
             If m_CurrPage < m_iPageRow - 1 Then
-                m_CurrPage += CType(1, Short)
-                m_iTotalPages += 1
+                m_CurrPage += 1S
+                m_iPageIndex += 1
                 ' The first row that did not fit becomes the first row of the next page.
-                m_OldRowIndex = lastrowindex
+                m_OldRowIndex = iNextPageFirstRow
 
 
                 If (PrinterSettings.PrintRange = PrintRange.SomePages) Then
@@ -737,9 +737,9 @@ InizioPagina:
                     ' pages only advance the row and column state, and no sheet is sent for them.
                     ' When the count reaches m_iFromPage the loop runs once more, and that page is
                     ' drawn on this Graphics.
-                    If (m_iFromPage >= m_iTotalPages And m_iTotalPages <= m_iToPage) Then
+                    If (m_iFromPage >= m_iPageIndex And m_iPageIndex <= m_iToPage) Then
                         GoTo InizioPagina
-                    ElseIf m_iToPage < m_iTotalPages Then
+                    ElseIf m_iToPage < m_iPageIndex Then
                         m_CurrPage = 0
                         m_OldColIndex = 0
                         m_iSumColCurrSplit = 0
@@ -767,13 +767,13 @@ InizioPagina:
 
                 ' m_OldRowIndex is not changed here, so the next page prints the same rows with
                 ' the columns from m_OldColIndex on.
-                m_CurrPage += CType(1, Short)
-                m_iTotalPages += 1
+                m_CurrPage += 1S
+                m_iPageIndex += 1
 
                 If (PrinterSettings.PrintRange = PrintRange.SomePages) Then
-                    If (m_iFromPage >= m_iTotalPages And m_iTotalPages <= m_iToPage) Then
+                    If (m_iFromPage >= m_iPageIndex And m_iPageIndex <= m_iToPage) Then
                         GoTo InizioPagina
-                    ElseIf m_iToPage < m_iTotalPages Then
+                    ElseIf m_iToPage < m_iPageIndex Then
                         m_CurrPage = 0
                         m_OldColIndex = 0
                         m_iSumColCurrSplit = 0
@@ -795,17 +795,17 @@ InizioPagina:
                 m_iSumColCurrSplit = 0
                 m_iCurrSplit = 0
                 If m_CurrPageRow < m_iPageRow - 1 Then
-                    ' lastrowindex comes from the last column page of the band. Every column page
+                    ' iNextPageFirstRow comes from the last column page of the band. Every column page
                     ' breaks at the same row, because each column sums the same row heights
                     ' against the same limit.
-                    m_OldRowIndex = lastrowindex
+                    m_OldRowIndex = iNextPageFirstRow
                     m_CurrPageRow += 1
-                    m_iTotalPages += 1
+                    m_iPageIndex += 1
 
                     If (PrinterSettings.PrintRange = PrintRange.SomePages) Then
-                        If (m_iFromPage >= m_iTotalPages And m_iTotalPages <= m_iToPage) Then
+                        If (m_iFromPage >= m_iPageIndex And m_iPageIndex <= m_iToPage) Then
                             GoTo InizioPagina
-                        ElseIf m_iToPage < m_iTotalPages Then
+                        ElseIf m_iToPage < m_iPageIndex Then
                             m_CurrPage = 0
                             m_OldColIndex = 0
                             m_iSumColCurrSplit = 0

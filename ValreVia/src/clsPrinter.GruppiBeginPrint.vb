@@ -179,7 +179,7 @@ Partial Public Class clsPrinter
 
         'imposto il contatore delle pagine corrente e della pagina totale
         m_CurrPage = 0
-        m_iTotalPages = 0
+        m_iPageIndex = 0
         m_iPageCol = 1
         m_iPageRow = 0
 

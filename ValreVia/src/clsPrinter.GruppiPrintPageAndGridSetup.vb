@@ -58,7 +58,7 @@ Partial Public Class clsPrinter
                 ' Pages outside the From..To range are still laid out, so the group, row and
                 ' column positions keep advancing, but nothing is drawn. The same test guards
                 ' every drawing call below.
-                If (PrinterSettings.PrintRange <> PrintRange.SomePages) Or (m_iFromPage <= m_iTotalPages And m_iToPage >= m_iTotalPages) Then
+                If (PrinterSettings.PrintRange <> PrintRange.SomePages) Or (m_iFromPage <= m_iPageIndex And m_iToPage >= m_iPageIndex) Then
                     'per ogni pagina e record ciclo e  stampo le intestaizone 
                     m_Rect = New Rectangle(0, iTop, Me.iGetPrinterWidth - 6, m_iHHeader - 10)
                     sVal = "Gruppo:" & m_tbGruppi(m_iCurrGruppo)("GRUPPO_APPART") & Environment.NewLine
@@ -132,7 +132,7 @@ Partial Public Class clsPrinter
 
                         'incremento prima di eseguire la parte grafica in quanto lo uso per sapre se devo uscire x verticale
                         Me.m_OldColIndex += 1
-                        If (PrinterSettings.PrintRange <> PrintRange.SomePages) Or (m_iFromPage <= m_iTotalPages And m_iToPage >= m_iTotalPages) Then
+                        If (PrinterSettings.PrintRange <> PrintRange.SomePages) Or (m_iFromPage <= m_iPageIndex And m_iToPage >= m_iPageIndex) Then
                             'inizio a scrivere 
                             m_Rect = New Rectangle(m_iWSumCol - arColumn.Value, iTop, arColumn.Value, m_iHGridColHeader)
 
@@ -198,7 +198,7 @@ Partial Public Class clsPrinter
 
                             End Select
 
-                            If (PrinterSettings.PrintRange <> PrintRange.SomePages) Or (m_iFromPage <= m_iTotalPages And m_iToPage >= m_iTotalPages) Then
+                            If (PrinterSettings.PrintRange <> PrintRange.SomePages) Or (m_iFromPage <= m_iPageIndex And m_iToPage >= m_iPageIndex) Then
                                 m_Rect = New Rectangle(m_iWSumCol - arColumn.Value, iTop, arColumn.Value, m_iHGridColHeader)
                                 ' The colours alternate on the row index within the group's
                                 ' own table, not on the position on the page.
@@ -244,7 +244,7 @@ Partial Public Class clsPrinter
 
                 If Not PrinterSettings.PrintRange = PrintRange.SomePages Then
 
-                ElseIf Me.m_iTotalPages >= Me.m_iToPage Then
+                ElseIf Me.m_iPageIndex >= Me.m_iToPage Then
                     Exit Sub
                 End If
             Else
@@ -270,7 +270,7 @@ Partial Public Class clsPrinter
                 ' m_StrFormat is shared by every call, so the alignment is put back to Center
                 ' right after this line.
                 m_StrFormat.Alignment = StringAlignment.Near
-                If (PrinterSettings.PrintRange <> PrintRange.SomePages) Or (m_iFromPage <= m_iTotalPages And m_iToPage >= m_iTotalPages) Then
+                If (PrinterSettings.PrintRange <> PrintRange.SomePages) Or (m_iFromPage <= m_iPageIndex And m_iToPage >= m_iPageIndex) Then
                     Using brTesto As New SolidBrush(m_tdbGrid.p_GridTextColor)
                         e.Graphics.DrawString(sVal, m_tdbGrid.Font, brTesto, m_Rect, m_StrFormat)
                     End Using
@@ -295,7 +295,7 @@ Partial Public Class clsPrinter
                 If Me.m_iCurrGruppo < m_tbGruppi.Rows.Count Then
                     If Not PrinterSettings.PrintRange = PrintRange.SomePages Then
 
-                    ElseIf Me.m_iTotalPages >= Me.m_iToPage Then
+                    ElseIf Me.m_iPageIndex >= Me.m_iToPage Then
                         Exit Sub
                     End If
                     m_bPrint = True
@@ -310,19 +310,19 @@ Partial Public Class clsPrinter
 SaltoPagina:
             ' A page ends only when it is in the range. Otherwise the page is counted and the loop
             ' lays out the next page on the same Graphics.
-            If (PrinterSettings.PrintRange <> PrintRange.SomePages) Or (m_iFromPage <= m_iTotalPages And m_iToPage >= m_iTotalPages) Then
+            If (PrinterSettings.PrintRange <> PrintRange.SomePages) Or (m_iFromPage <= m_iPageIndex And m_iToPage >= m_iPageIndex) Then
                 e.HasMorePages = True
 
                 Exit Do
             End If
-            m_iTotalPages += 1
+            m_iPageIndex += 1
 
 
         Loop
 
-        ' m_iTotalPages counts pages and is the value the range checks compare with From and
+        ' m_iPageIndex counts pages and is the value the range checks compare with From and
         ' To.
-        m_iTotalPages += 1
+        m_iPageIndex += 1
 
         'fine ciclo del gruppo
 

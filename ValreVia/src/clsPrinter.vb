@@ -42,7 +42,7 @@ Partial Public Class clsPrinter
     Private m_bDebug As Boolean
     Private m_iFromPage As Integer
     Private m_iToPage As Integer
-    Private m_iTotalPages As Integer
+    Private m_iPageIndex As Integer
 
     Private m_frmMessage As frmMessage
     Private m_iPageCount As Int16
@@ -116,7 +116,7 @@ Partial Public Class clsPrinter
     Private m_clrRowLine As Color
     Private m_clrColText As Color
     Private m_fntFooter As Font
-    Private m_listIndex As New List(Of Int32)
+    Private m_lstGroupFirstCols As New List(Of Int32)
 
 
     Private Const WCellFactor As Int16 = 40
