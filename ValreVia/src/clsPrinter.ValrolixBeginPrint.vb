@@ -42,7 +42,7 @@ Partial Public Class clsPrinter
 
         ' The list must hold at least one item. Only the first item is printed, and its lists
         ' are copied into new queues each job.
-        m_iItemCount = 0
+        m_iCurrItem = 0
 
 
         'assumiamo uno solo

@@ -157,7 +157,7 @@ NEWPAGE:
 
             m_iCurrY = m_XRect.Y
 
-            m_iCurrY += m_XRect.Height + 30
+            m_iCurrY += m_XRect.Height + VERTSPACE
 
             'print intestazione lato destro
             'formato stringa near per cui il disegno deve partire dal rect.x
@@ -210,9 +210,9 @@ NEWPAGE:
 
             'decido il punto Y successivo in base all'altezza massima emersa tra i due print
             If (m_XRect.Height > m_RightHeight) Then
-                m_iCurrY += m_XRect.Height + 30
+                m_iCurrY += m_XRect.Height + VERTSPACE
             Else
-                m_iCurrY += m_RightHeight + 30
+                m_iCurrY += m_RightHeight + VERTSPACE
             End If
 
             ImpostaFont("Arial", 10, True, False, True)
@@ -234,7 +234,7 @@ NEWPAGE:
             'stampo
             xGraph.DrawString(m_objToPrint.p_sAppartamento, myXfont, XBrushes.Black, m_XRect, m_sXFormat)
 
-            m_iCurrY += m_XRect.Height + 30
+            m_iCurrY += m_XRect.Height + VERTSPACE
 
         End If
 
@@ -246,26 +246,26 @@ NEWPAGE:
 
 
             'Print the first 3 cells
-            Dim iTableWidth As Int32 = CInt(pWidth / 4)
+            Dim iCellWidth As Int32 = CInt(pWidth / 4)
 
             ' Holds the Y where the first table starts, so all three columns begin at the same
             ' top.
-            Dim iFirstX As Int32 = m_iCurrY
+            Dim iStartY As Int32 = m_iCurrY
 
             Dim I As Int32
             For I = 0 To 2
 
-                m_iCurrY = iFirstX
-                m_iCurrX = CInt((iTableWidth * I) + m_NetPrinter.DefaultPageSettings.HardMarginX)
+                m_iCurrY = iStartY
+                m_iCurrX = CInt((iCellWidth * I) + m_NetPrinter.DefaultPageSettings.HardMarginX)
 
                 'inizio con le due celle contigue perchè la larghezza è uguale
                 If I < 2 Then
-                    m_XRect.Width = iTableWidth
+                    m_XRect.Width = iCellWidth
                 Else
                     ' The third column takes the remaining width, so the row ends exactly at
                     ' pWidth. With pWidth 555 each quarter is CInt(138.75) = 139 and the third
                     ' column is 277.
-                    m_XRect.Width = pWidth - (iTableWidth * 2)
+                    m_XRect.Width = pWidth - (iCellWidth * 2)
                 End If
 
                 'stampa testata
@@ -487,7 +487,7 @@ NEWPAGE:
             m_iCurrY += m_XRect.Height
 
             ' Leave a 30 point gap before the summary table.
-            m_iCurrY += 30
+            m_iCurrY += VERTSPACE
             m_SpeseDrawn = True
         End If
 
@@ -546,7 +546,7 @@ NEWPAGE:
         End If
 
         'print pie pagina
-        m_iCurrY += m_XRect.Height + 30
+        m_iCurrY += m_XRect.Height + VERTSPACE
 
         ' The footer's height is the sum of its lines' heights, each measured as it is drawn
         ' below (XGraphics measures joined lines as one), so the footer moves to a new page as a

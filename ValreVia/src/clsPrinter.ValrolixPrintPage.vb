@@ -67,7 +67,7 @@ Partial Public Class clsPrinter
 
                 'mando a capo anche l'altezza dell'immagine che è uguale all'altezza della stringa perchè di solito le scritte sotto l'immagine sotto poche e corte
                 m_iCurrY = m_Rect.Height
-                m_iCurrY += m_Rect.Height + 30
+                m_iCurrY += m_Rect.Height + VERTSPACE
 
                 ImpostaFont("Arial", 10, True)
                 m_Rect.Width = e.Graphics.MeasureString(m_objToPrint.p_sIntestazioneRight, Font).Width + 5 'aggiungo 5 per fare in modo che non considerare il bordo che causava l'andata a capo
@@ -95,7 +95,7 @@ Partial Public Class clsPrinter
                 'metto i dati in stampa
                 If m_bPrint Then e.Graphics.DrawString(m_objToPrint.p_sIntestazioneLeft, Font, Brushes.Black, m_Rect, m_sFormat)
                 'faccio in modo di prendere in considerazione il valore maggiore in altezza tra la parta dx e sx
-                If m_Rect.Height > m_RightHeight Then m_iCurrY += m_Rect.Height + 30 Else m_iCurrY += m_RightHeight + 30
+                If m_Rect.Height > m_RightHeight Then m_iCurrY += m_Rect.Height + VERTSPACE Else m_iCurrY += m_RightHeight + VERTSPACE
 
                 ImpostaFont("Arial", 10, True, , True)
                 m_Rect.Width = e.Graphics.MeasureString(m_objToPrint.p_sAppartamento, Font).Width + 5 'aggiungo 5 per fare in modo che non considerare il bordo che causava l'andata a capo
@@ -109,7 +109,7 @@ Partial Public Class clsPrinter
                 If m_bPrint Then
                     e.Graphics.DrawString(m_objToPrint.p_sAppartamento, Font, Brushes.Black, m_Rect, m_sFormat)
                 End If
-                m_iCurrY += m_Rect.Height + 30
+                m_iCurrY += m_Rect.Height + VERTSPACE
             End If
 
             'disegno la prima tableLayoutPanel(3 colonne)
@@ -417,7 +417,7 @@ Partial Public Class clsPrinter
                 'faccio in modo di chiudere la cella
                 m_iCurrY += m_Rect.Height
                 ' Leaves 30 units of space before the totals block.
-                m_iCurrY += 30
+                m_iCurrY += VERTSPACE
                 m_SpeseDrawn = True
             End If
 
@@ -491,7 +491,7 @@ Partial Public Class clsPrinter
             End If
 
             'disegno la cella "Nota"
-            m_iCurrY += m_Rect.Height + 30
+            m_iCurrY += m_Rect.Height + VERTSPACE
 
             'faccio in modo da includere tutto il contenuto della gazzetta nella variabile
             m_sToPrint = ""
@@ -527,9 +527,9 @@ Partial Public Class clsPrinter
                 Next
 
                 'SE HO TERMINATO TUTTI GLI ELEMENTI ESCO DAL CICLO ALTRIMENTI RIMANDO L'ESECUZIONE
-                If m_iItemCount < m_lstObjToPrint.Count - 1 Then
+                If m_iCurrItem < m_lstObjToPrint.Count - 1 Then
                     'termina l'utlimo foglio e ritorno all'esecuzione della funzione con il prossimo elemento dell'oggetto
-                    m_iItemCount += 1
+                    m_iCurrItem += 1
                     'riabilito la numerazione delle pagine
                     m_iPageCount = 0
                     'resetto tutti i valori globali
@@ -543,7 +543,7 @@ Partial Public Class clsPrinter
                     m_dSpese = 0
 
                     'imposto le code che dovrò ciclare per fare in modo di svotarle ad mano che l'enumerazione procede
-                    m_objToPrint = m_lstObjToPrint.Item(m_iItemCount)
+                    m_objToPrint = m_lstObjToPrint.Item(m_iCurrItem)
                     ' The queues are built from the statement's rows, and rows leave them as they
                     ' are drawn whole. A row cut by a page break is drawn on the next page.
                     m_PrenQueue = New Queue(Of clsValrolixPren)(m_objToPrint.p_EuroPren)

@@ -48,7 +48,7 @@ Partial Public Class clsPrinter
     Private m_iPageCount As Int16
     Private m_Rect As New System.Drawing.Rectangle
     Private m_sFormat As New StringFormat
-    Private m_iItemCount As Int16
+    Private m_iCurrItem As Int16
     Private m_lstObjToPrint As New List(Of clsValrolix)
     Private m_objToPrint As clsValrolix
     Private m_objEuroPren As clsValrolixPren
@@ -84,7 +84,6 @@ Partial Public Class clsPrinter
     Private m_xTxFormatter As PdfSharp.Drawing.Layout.XTextFormatter
     Private m_StrFormat As New StringFormat
 
-    Private m_PageCount As Int16
     Private m_CurrPage As Int16
     Private m_TitleHeight As Int16
     Private m_iPageCol As Integer
@@ -432,7 +431,6 @@ Partial Public Class clsPrinter
 
         Dim bPrinterFound As Boolean = False
         Dim strPrinter As String
-        Dim ObjPrinter As New Drawing.Printing.PrinterSettings
 
         If bShowMessage Then
             If sPrinterName Is Nothing Or sPrinterName = "" Then
