@@ -169,7 +169,7 @@ InizioPagina:
                     m_Rect = New Rectangle(m_iWSumCol - m_tdbGrid.ColWidth(c) - 5, sumGridHeaderCol, m_tdbGrid.ColWidth(c) + 5, m_lstRowHeight(r))
 
                     Dim formtext As String
-                    formtext = FormattedText(GridCellValue(r, c), m_tdbGrid.Columns(c).NumberFormat.ToString.ToLower)
+                    formtext = FormattedText(GridCellValue(r, c), m_tdbGrid.Columns(c).NumberFormat.ToLower)
                     If (PrinterSettings.PrintRange = PrintRange.SomePages) Then
                         If (m_iFromPage <= m_iPageIndex And m_iToPage >= m_iPageIndex) Then
                             ' With p_bSfondoBianco set, cells get no fill and text is black; only
@@ -326,7 +326,7 @@ InizioPagina:
 
                             e.Graphics.FillRectangle(Brushes.LightGray, m_Rect)
                             Dim formtext As String
-                            formtext = FormattedText(m_tdbGrid.Columns(c).FooterText, m_tdbGrid.Columns(c).NumberFormat.ToString.ToLower)
+                            formtext = FormattedText(m_tdbGrid.Columns(c).FooterText, m_tdbGrid.Columns(c).NumberFormat.ToLower)
                             If m_iPageCol > 1 Then
                                 Select Case iCntColForRow
                                     Case 0
@@ -346,7 +346,7 @@ InizioPagina:
 
                         e.Graphics.FillRectangle(Brushes.LightGray, m_Rect)
                         Dim formtext As String
-                        formtext = FormattedText(m_tdbGrid.Columns(c).FooterText, m_tdbGrid.Columns(c).NumberFormat.ToString.ToLower)
+                        formtext = FormattedText(m_tdbGrid.Columns(c).FooterText, m_tdbGrid.Columns(c).NumberFormat.ToLower)
                         If m_iPageCol > 1 Then
                             Select Case iCntColForRow
                                 Case 0
@@ -534,7 +534,7 @@ InizioPagina:
                     m_cellStyle = m_tdbGrid.p_lstCellStyle.Where(Function(cell) cell.iRowIndex = r And cell.iColIndex = c).Select(Function(cell) cell).ToList
                     m_Rect = New Rectangle(m_iWSumCol - m_tdbGrid.ColWidth(c) - 5, sumGridHeaderCol, m_tdbGrid.ColWidth(c) + 5, m_lstRowHeight(r))
                     Dim formtext As String
-                    formtext = FormattedText(GridCellValue(r, c), m_tdbGrid.Columns(c).NumberFormat.ToString.ToLower)
+                    formtext = FormattedText(GridCellValue(r, c), m_tdbGrid.Columns(c).NumberFormat.ToLower)
 
 
 
@@ -634,7 +634,7 @@ InizioPagina:
                         If m_tdbGrid.ColumnFooters Then
                             If m_bDebug Then MessageBox.Show("STAMPO FOOTER COLONNA " & c)
                             Dim formtext As String
-                            formtext = FormattedText(m_tdbGrid.Columns(c).FooterText, m_tdbGrid.Columns(c).NumberFormat.ToString.ToLower)
+                            formtext = FormattedText(m_tdbGrid.Columns(c).FooterText, m_tdbGrid.Columns(c).NumberFormat.ToLower)
                             m_iFormatFlagsTmp = m_StrFormat.FormatFlags
                             m_StrFormat.FormatFlags = StringFormatFlags.NoWrap
                             m_Rect = New Rectangle(m_iWSumCol - m_tdbGrid.ColWidth(c) - 5, sumGridHeaderCol, m_tdbGrid.ColWidth(c) + 5, m_iHGridColHeader)
@@ -651,7 +651,7 @@ InizioPagina:
                     If m_tdbGrid.ColumnFooters Then
                         If m_bDebug Then MessageBox.Show("STAMPO FOOTER COLONNA " & c)
                         Dim formtext As String
-                        formtext = FormattedText(m_tdbGrid.Columns(c).FooterText, m_tdbGrid.Columns(c).NumberFormat.ToString.ToLower)
+                        formtext = FormattedText(m_tdbGrid.Columns(c).FooterText, m_tdbGrid.Columns(c).NumberFormat.ToLower)
                         m_iFormatFlagsTmp = m_StrFormat.FormatFlags
                         m_StrFormat.FormatFlags = StringFormatFlags.NoWrap
                         m_Rect = New Rectangle(m_iWSumCol - m_tdbGrid.ColWidth(c) - 5, sumGridHeaderCol, m_tdbGrid.ColWidth(c) + 5, m_iHGridColHeader)

@@ -182,7 +182,7 @@ Partial Public Class clsPrinter
         m_lstCellStyle = New List(Of HSSFCellStyle)
 
         'indice dei colori personalizzati
-        m_iIndexColor = 30
+        m_iIndexColor = COLORSTART
 
         Dim lstCellStyle As List(Of clsGridCellStyle)
 
@@ -244,13 +244,12 @@ Partial Public Class clsPrinter
             CellCaptionStyle.TopBorderColor = COLORDIVIDER
             CellCaptionStyle.WrapText = True
 
-            Dim sFont As IFont = filexls.CreateFont()
-            sFont.Color = 9
-            CellCaptionStyle.SetFont(sFont)
+            Dim xlsCaptionFont As IFont = filexls.CreateFont()
+            xlsCaptionFont.Color = 9
+            CellCaptionStyle.SetFont(xlsCaptionFont)
 
             'Scorre tutte le grid passate in argomento
             Dim Styleindex As Integer
-            Dim bRigaPari As Boolean
             Dim currentCell As HSSFCell
             Dim dcCurrent As C1.Win.C1TrueDBGrid.C1DataColumn
             Dim objToInsert As Object
@@ -288,7 +287,7 @@ Partial Public Class clsPrinter
                                 currentCell.SetCellValue(dcCurrent.Caption)
                                 ' NPOI widths are in 1/256 of a character. A grid width of 100
                                 ' becomes 4000 units, about 15.6 characters.
-                                sheetEX.SetColumnWidth(iCellIndex, objTdbGridXLS.ColWidth(objTdbGridXLS.ColIndex(dcCurrent)) * 40)
+                                sheetEX.SetColumnWidth(iCellIndex, objTdbGridXLS.ColWidth(objTdbGridXLS.ColIndex(dcCurrent)) * WCellFactor)
                             Else
                                 'carica la riga della grid
                                 If iRow - m_OldRowIndex - 1 = objTdbGridXLS.RowCount - 1 Then
@@ -299,21 +298,21 @@ Partial Public Class clsPrinter
                                         ' Even rows use styles 1 to 8 and 17, odd rows use 9 to 16
                                         ' and 18.
                                         If (iRow - m_OldRowIndex - 1) Mod 2 = 0 Then
-                                            Styleindex = 6 'last row even right cell style
+                                            Styleindex = CELLDEFAULTSTYLE.EVENBOTRIGHT
                                         Else
-                                            Styleindex = 14 'last row odd right cell style
+                                            Styleindex = CELLDEFAULTSTYLE.ODDBOTRIGHT
                                         End If
                                     ElseIf iCellIndex = 0 Then
                                         If (iRow - m_OldRowIndex - 1) Mod 2 = 0 Then
-                                            Styleindex = 8 'last row even left cell style
+                                            Styleindex = CELLDEFAULTSTYLE.EVENBOTLEFT
                                         Else
-                                            Styleindex = 16 'last row odd left cell style
+                                            Styleindex = CELLDEFAULTSTYLE.ODDBOTLEFT
                                         End If
                                     Else
                                         If (iRow - m_OldRowIndex - 1) Mod 2 = 0 Then
-                                            Styleindex = 7 'last row even center cell style
+                                            Styleindex = CELLDEFAULTSTYLE.EVENBOT
                                         Else
-                                            Styleindex = 15 'last row odd center cell style
+                                            Styleindex = CELLDEFAULTSTYLE.ODDBOT
                                         End If
                                     End If
 
@@ -321,48 +320,48 @@ Partial Public Class clsPrinter
                                     'carica la prima riga della grid
                                     If iCellIndex = iLastCellIndex Then
                                         If (iRow - m_OldRowIndex - 1) Mod 2 = 0 Then
-                                            Styleindex = 4 'first row even right cell style
+                                            Styleindex = CELLDEFAULTSTYLE.EVENTOPRIGTH
                                         Else
-                                            Styleindex = 12 'first row odd right cell style
+                                            Styleindex = CELLDEFAULTSTYLE.ODDTOPRIGTH
                                         End If
                                     ElseIf iCellIndex = 0 Then
                                         If (iRow - m_OldRowIndex - 1) Mod 2 = 0 Then
-                                            Styleindex = 2 'first row even left cell style
+                                            Styleindex = CELLDEFAULTSTYLE.EVENTOPLEFT
                                         Else
-                                            Styleindex = 10 'first row odd left cell style
+                                            Styleindex = CELLDEFAULTSTYLE.ODDTOPLEFT
                                         End If
                                     Else
                                         If (iRow - m_OldRowIndex - 1) Mod 2 = 0 Then
-                                            Styleindex = 3 'center row even center cell style 
+                                            Styleindex = CELLDEFAULTSTYLE.EVENTOP
                                         Else
-                                            Styleindex = 11 'first row odd center cell style
+                                            Styleindex = CELLDEFAULTSTYLE.ODDTOP
                                         End If
                                     End If
                                 Else
                                     'caso righe centrali della grid
                                     If iCellIndex = iLastCellIndex Then
                                         If (iRow - m_OldRowIndex - 1) Mod 2 = 0 Then
-                                            Styleindex = 5  'center row even right cell style 
+                                            Styleindex = CELLDEFAULTSTYLE.EVENRIGHT
                                         Else
-                                            Styleindex = 13  'center row odd right cell style 
+                                            Styleindex = CELLDEFAULTSTYLE.ODDRIGHT
                                         End If
                                     ElseIf iCellIndex = 0 Then
                                         If (iRow - m_OldRowIndex - 1) Mod 2 = 0 Then
-                                            Styleindex = 1  'center row even left cell style 
+                                            Styleindex = CELLDEFAULTSTYLE.EVENLEFT
                                         Else
-                                            Styleindex = 9  'center row odd left cell style 
+                                            Styleindex = CELLDEFAULTSTYLE.ODDLEFT
                                         End If
                                     Else
                                         If (iRow - m_OldRowIndex - 1) Mod 2 = 0 Then
-                                            Styleindex = 17  'center row even left cell style
+                                            Styleindex = CELLDEFAULTSTYLE.EVENMID
                                         Else
-                                            Styleindex = 18  'center row odd left cell style 
+                                            Styleindex = CELLDEFAULTSTYLE.ODDMID
                                         End If
                                     End If
                                 End If
 
                                 'prima verifica se esiste già un foglio di stile con le indicanzioni del datafield corrente
-                                lstCellStyle = (From cell In objTdbGridXLS.p_lstCellStyle Where cell.iRowIndex = iRow - m_OldRowIndex - 1 And cell.iColIndex = iCellIndex And cell.oCurrentText = GridCellValue(iRow - m_OldRowIndex - 1, objTdbGridXLS.ColIndex(dcCurrent)) And cell.oFormat = dcCurrent.NumberFormat.ToString.ToLower Select cell).ToList
+                                lstCellStyle = (From cell In objTdbGridXLS.p_lstCellStyle Where cell.iRowIndex = iRow - m_OldRowIndex - 1 And cell.iColIndex = iCellIndex And cell.oCurrentText = GridCellValue(iRow - m_OldRowIndex - 1, objTdbGridXLS.ColIndex(dcCurrent)) And cell.oFormat = dcCurrent.NumberFormat.ToLower Select cell).ToList
 
                                 'Condizione di inserimento celle con stili particolari
                                 'Carica Singolo Stile
@@ -371,11 +370,11 @@ Partial Public Class clsPrinter
                                     ' matches the row, the visible cell index, the shown text and
                                     ' the number format it was recorded with. Otherwise the
                                     ' positional style chosen above is kept.
-                                    Styleindex = FindCellStyle(filexls, objTdbGridXLS, iRow - m_OldRowIndex - 1, iCellIndex, lstCellStyle, GridCellValue(iRow - m_OldRowIndex - 1, objTdbGridXLS.ColIndex(dcCurrent)), dcCurrent.NumberFormat.ToString.ToLower)
+                                    Styleindex = FindCellStyle(filexls, objTdbGridXLS, iRow - m_OldRowIndex - 1, iCellIndex, lstCellStyle, GridCellValue(iRow - m_OldRowIndex - 1, objTdbGridXLS.ColIndex(dcCurrent)), dcCurrent.NumberFormat.ToLower)
                                 End If
 
                                 'carica il dato della cella 
-                                objToInsert = FormatXlsValue(GridCellValue(iRow - m_OldRowIndex - 1, objTdbGridXLS.ColIndex(dcCurrent)), dcCurrent.NumberFormat.ToString.ToLower())
+                                objToInsert = FormatXlsValue(GridCellValue(iRow - m_OldRowIndex - 1, objTdbGridXLS.ColIndex(dcCurrent)), dcCurrent.NumberFormat.ToLower())
                                 ' objToInsert is an Object, so the SetCellValue overload is picked
                                 ' at run time from the value FormatXlsValue returned.
                                 currentCell.SetCellValue(objToInsert)
@@ -383,9 +382,8 @@ Partial Public Class clsPrinter
                             End If
 
                             'invio delle colonne nascoste
-                            bRigaPari = Nothing
                             Styleindex = -1
-                            sFont = Nothing
+                            xlsCaptionFont = Nothing
                             currentCell = Nothing
                             iCellIndex += 1
                         End If
@@ -423,10 +421,10 @@ Partial Public Class clsPrinter
                             lstCellStyle.Add(newCellStyle)
 
                             'Carica il singolo stile se trovato
-                            Styleindex = FindCellStyle(filexls, objTdbGridXLS, -1, iCellIndex, lstCellStyle, dcCurrent.FooterText, dcCurrent.NumberFormat.ToString.ToLower)
+                            Styleindex = FindCellStyle(filexls, objTdbGridXLS, -1, iCellIndex, lstCellStyle, dcCurrent.FooterText, dcCurrent.NumberFormat.ToLower)
 
                             'carica il dato della cella 
-                            objToInsert = FormatXlsValue(dcCurrent.FooterText, dcCurrent.NumberFormat.ToString.ToLower())
+                            objToInsert = FormatXlsValue(dcCurrent.FooterText, dcCurrent.NumberFormat.ToLower())
                             currentCell.SetCellValue(objToInsert)
                             currentCell.CellStyle = m_lstCellStyle(Styleindex)
                             iCellIndex += 1
@@ -520,12 +518,12 @@ Partial Public Class clsPrinter
                             Return Decimal.Divide(dEuro, 100)
                         End If
                     Case "dd/mm/yyyy"
-                        Dim dateTXT As Date
-                        ' When TryParse fails, dateTXT keeps Date.MinValue, which formats as
+                        Dim dtValue As Date
+                        ' When TryParse fails, dtValue keeps Date.MinValue, which formats as
                         ' 01/01/0001, and the original text is returned unchanged. A real date of
                         ' that day is treated the same way.
-                        Date.TryParse(obValue, dateTXT)
-                        If dateTXT.ToString("dd/MM/yyyy").Equals("01/01/0001") Then
+                        Date.TryParse(obValue, dtValue)
+                        If dtValue.ToString("dd/MM/yyyy").Equals("01/01/0001") Then
                             Return obValue
                         Else
                             Return CDate(obValue)

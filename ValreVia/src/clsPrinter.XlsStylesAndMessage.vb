@@ -117,7 +117,6 @@ Partial Public Class clsPrinter
     ''' </summary>
     Private Function FindCellStyle(ByRef xlsWorkBook As HSSFWorkbook, ByVal tdbGrid As clsTdbGridNet, ByVal iRow As Integer, ByVal iCol As Integer, ByVal cellStyle As List(Of clsGridCellStyle), ByVal sValue As String, ByVal sFormat As String) As Short
         Dim iFntColor As Short
-        Dim strXlsSizeValue As String
         Dim cGridColum As C1DisplayColumn
         Dim xlsFont As IFont
         Dim xlsFontAssigned As IFont
@@ -438,7 +437,7 @@ Partial Public Class clsPrinter
     End Sub
     Public Sub MessageClear()
         If Me.m_frmMessage.InvokeRequired Then
-            Dim del As New DelMessageAddValue(AddressOf Handle_MessageClear)
+            Dim del As New DelMessageClear(AddressOf Handle_MessageClear)
             Me.m_frmMessage.Invoke(del)
         Else
             Handle_MessageClear()
